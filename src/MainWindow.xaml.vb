@@ -1,0 +1,254 @@
+Imports System.Collections.ObjectModel
+Imports System.Data.OleDb
+Imports System.Drawing
+Imports System.Security.Cryptography
+Imports System.Windows
+Imports System.Windows.Controls
+Imports System.Windows.Forms
+Imports System.Windows.Input
+Imports System.Windows.Threading
+Imports QuadaLor.clsUtilities
+Imports QuadaLor.Request
+Imports TVEngine.Events
+Imports TVLibrary.Interfaces
+Imports TVService
+Imports TVService.Channels
+Imports TVServiceClients
+Imports TVServices.Core
+Imports WinTVPublic
+Imports System.Windows.Ink
+Imports System.Printing
+Imports System.Windows.Xps
+Imports System.Windows.Controls.Primitives
+Imports System.Windows.Media.Animation
+
+''' <summary>
+''' Interaction logic for MainWindow.xaml
+''' </summary>
+Partial Public Class MainWindow
+    Inherits Window
+
+    Private Const NonPrintableASCII_160 As String = Chr(160)   'Karakter 160 = Character.toString((char)160);
+    ''' <summary>
+    ''' Character 160 is a non-breaking space, which keeps these words on one line. This text ends
+    ''' with a non-breaking space, while the saved text ends with an ordinary space.
+    ''' </summary>
+    Private Const SaveResult_NotSaved As String = Chr(160) & "Resultaat" & Chr(160) & "bevraging" & Chr(160)   ' 160 = NonBreakSpace
+    Private Const SaveResult_Saved As String = Chr(160) & "Resultaat" & Chr(160) & "bevraging opgeslagen "   ' 160 = NonBreakSpace
+    Private ReadOnly m_strAppTitle As String = "MeldaVik Beeldcentrale"
+
+    Private serviceFactory As WinTVPublic.ServiceFactory
+    Private liveTVServices_TV As WinTVPublic.LiveTVServices = Nothing
+
+    Private dt As DispatcherTimer = Nothing
+
+    Private channels As List(Of TVServices.Core.Channel)
+    Private currentPictures As ObservableCollection(Of CurrentPicture) = Nothing
+    Private currentChannels As ObservableCollection(Of ChannelInformation)
+    Private boards As List(Of TVServices.Core.Board)
+
+    Private m_bServiceFactoryIsPresent As Boolean = False
+    Private m_bHauppauge_IsPaused As Boolean = False
+    Private m_bHauppauge_IsPlaying As Boolean = False
+    Private m_bHauppauge_IsVisible As Boolean = False
+    Private m_bHauppauge_IsRecording As Boolean = False
+    Private m_bMediaElement_IsPaused As Boolean = False
+    Private m_bMediaElement_IsPlaying As Boolean = False
+    Private m_bMediaElement_IsVisible As Boolean = False
+    Private m_bIsMute As Boolean = False
+    Private m_bIsSQLServer As Boolean = False
+    ''' <summary>
+    ''' Starts True and stays True while the window is set up, so code can tell start-up changes
+    ''' from user actions.
+    ''' </summary>
+    Private m_bIsLoading As Boolean = True
+    Private m_bIsProduction As Boolean = False
+    Private m_bNoRecurrency As Boolean = False
+    Private m_bHasBeenDropped As Boolean = False
+    Private m_bIsDragging As Boolean = False
+    ''' <summary>
+    ''' Both the sending and the receiving copy use this name, so changing it in one build only
+    ''' stops commands being passed between copies.
+    ''' </summary>
+    Private ReadOnly m_strNamedPipeName As String = "BeeldcentraleTest"
+    Private m_strExtraSmallImageSource As String = "16"
+    Private m_strSmallImageSource As String = "16"
+    Private m_strLargeImageSource As String = "32"
+    Private m_strExtraLargeImageSource As String = "48"
+    Private m_strCurrentDatabaseNameAndDirectory As String = String.Empty
+    Private m_strRegistryPath As String = String.Empty
+    Private m_strPathHelpFile As String = String.Empty
+    Private m_strConnection As String = String.Empty
+    Private m_strMyCommand As String = String.Empty
+    Private m_strLastSearchPath As String = String.Empty
+    Private m_strLastVideoPath As String = String.Empty
+    Private m_strLastChannel As String = String.Empty
+    Private m_strLastTab As String = String.Empty
+    Private m_strTempRecordingFile As String = String.Empty
+    Private channelIndex As Integer = 0
+    ''' <summary>
+    ''' -1 means no channel has been chosen yet, so the first choice always differs from the last
+    ''' one.
+    ''' </summary>
+    Private channelIndex_Last As Integer = (-1)
+    ''' <summary>
+    ''' -1 means no video entry has been chosen yet.
+    ''' </summary>
+    Private m_iLastIndexVideo As Integer = (-1)
+    Private m_iInstantiated As Integer = 0
+    Private m_iCurrentPage As Integer = 0
+    Private m_iStatusbarCounter As Integer = 0
+    Private m_lCurrentVersionMeldaVik As Long = 0L
+    ''' <summary>
+    ''' These are ReadOnly and set to 0 here, so they stay 0 unless the constructor assigns them.
+    ''' </summary>
+    Private ReadOnly dblSplitterHorizontal As Double = 0
+    Private ReadOnly dblSplitterVertical As Double = 0
+    Private startPoint As System.Windows.Point = New System.Windows.Point()
+    Private touchPoint As System.Windows.Input.TouchPoint = Nothing
+    Private cursorPosition As System.Windows.Point = New System.Windows.Point()
+    Private currImage As System.Drawing.Image
+
+    Private PipeManager As NamedPipeManager = Nothing
+    Private con As OleDbConnection = Nothing
+
+    Friend WithEvents MainWindowBeeldcentrale As MainWindow
+    Friend WithEvents LayoutRoot As System.Windows.Controls.Grid
+    Friend WithEvents Ribbon As System.Windows.Controls.Ribbon.Ribbon
+    Friend WithEvents RibbonQuickAccessToolBar1 As System.Windows.Controls.Ribbon.RibbonQuickAccessToolBar
+    Friend WithEvents RibbonApplicationMenu As System.Windows.Controls.Ribbon.RibbonApplicationMenu
+    Friend WithEvents RibbonApplicationMenu_About As System.Windows.Controls.Ribbon.RibbonButton
+    Friend WithEvents RibbonApplicationMenu_Close As System.Windows.Controls.Ribbon.RibbonButton
+    Friend WithEvents RibbonApplicationMenuMenuItem_Open As System.Windows.Controls.Ribbon.RibbonApplicationMenuItem
+    Friend WithEvents RibbonApplicationMenuMenuItem_Video As System.Windows.Controls.Ribbon.RibbonApplicationMenuItem
+    Friend WithEvents RibbonApplicationMenuMenuItem_Print As System.Windows.Controls.Ribbon.RibbonApplicationMenuItem
+    Friend WithEvents RibbonApplicationMenuMenuItem_Help_PDF As System.Windows.Controls.Ribbon.RibbonApplicationMenuItem
+    Friend WithEvents ribbonApplicationMenuMenuItem_Settings_Video_Picture As System.Windows.Controls.Ribbon.RibbonApplicationMenuItem
+    Friend WithEvents ribbonApplicationMenuMenuItem_Settings_Video_Status As System.Windows.Controls.Ribbon.RibbonApplicationMenuItem
+    Friend WithEvents ribbonApplicationMenuMenuItem_Settings_Channels As System.Windows.Controls.Ribbon.RibbonApplicationMenuItem
+    Friend WithEvents RibbonTab_Start As System.Windows.Controls.Ribbon.RibbonTab
+    Friend WithEvents RibbonTab_Start_File As System.Windows.Controls.Ribbon.RibbonGroup
+    Friend WithEvents button_RibbonTab_Start_File_Open As System.Windows.Controls.Ribbon.RibbonButton
+    Friend WithEvents button_RibbonTab_Start_File_Print As System.Windows.Controls.Ribbon.RibbonButton
+    Friend WithEvents button_RibbonTab_Start_File_Copy As System.Windows.Controls.Ribbon.RibbonButton
+    Friend WithEvents button_RibbonTab_Start_File_Paste As System.Windows.Controls.Ribbon.RibbonButton
+    Friend WithEvents button_RibbonTab_Start_File_Delete As System.Windows.Controls.Ribbon.RibbonButton
+    Friend WithEvents RibbonTab_Start_PictureCenter As System.Windows.Controls.Ribbon.RibbonGroup
+    Friend WithEvents image_RibbonTab_Start_PictureCenter_OnTop As System.Windows.Controls.Image
+    Friend WithEvents checkbox_RibbonTab_Start_PictureCenter_OnTop As System.Windows.Controls.Ribbon.RibbonCheckBox
+    Friend WithEvents RibbonTab_Start_SnapShot As System.Windows.Controls.Ribbon.RibbonGroup
+    Friend WithEvents button_RibbonTab_Start_SnapShot_Beginning As System.Windows.Controls.Ribbon.RibbonButton
+    Friend WithEvents button_RibbonTab_Start_SnapShot_Step_Back As System.Windows.Controls.Ribbon.RibbonButton
+    Friend WithEvents slider_RibbonTab_Start_Position As System.Windows.Controls.Slider
+    Friend WithEvents button_RibbonTab_Start_SnapShot_Step_Forward As System.Windows.Controls.Ribbon.RibbonButton
+    Friend WithEvents button_RibbonTab_Start_SnapShot_End As System.Windows.Controls.Ribbon.RibbonButton
+    Friend WithEvents button_RibbonTab_Start_SnapShot_Pause As System.Windows.Controls.Ribbon.RibbonButton
+    Friend WithEvents button_RibbonTab_Start_SnapShot_SnapShot As System.Windows.Controls.Ribbon.RibbonButton
+    Friend WithEvents button_RibbonTab_Start_SnapShot_Play As System.Windows.Controls.Ribbon.RibbonButton
+    Friend WithEvents txt_RibbonTab_Start_SnapShot_Duration As System.Windows.Controls.TextBlock
+    Friend WithEvents RibbonTab_Start_Record As System.Windows.Controls.Ribbon.RibbonGroup
+    Friend WithEvents button_RibbonTab_Start_Record_Record_Start As System.Windows.Controls.Ribbon.RibbonButton
+    Friend WithEvents button_RibbonTab_Start_Record_Record_Stop As System.Windows.Controls.Ribbon.RibbonButton
+    Friend WithEvents button_RibbonTab_Start_Record_OpenFile As System.Windows.Controls.Ribbon.RibbonButton
+    Friend WithEvents label_RibbonTab_Start_Record_Recording As System.Windows.Controls.TextBlock
+    Friend WithEvents RibbonTab_Start_VideoSource As System.Windows.Controls.Ribbon.RibbonGroup
+    Friend WithEvents button_RibbonTab_Start_VideoSource_Channel_Down As System.Windows.Controls.Ribbon.RibbonButton
+    Friend WithEvents combobox_RibbonTab_Start_VideoSource_Channels As System.Windows.Controls.ComboBox
+    Friend WithEvents button_RibbonTab_Start_VideoSource_Watch As System.Windows.Controls.Ribbon.RibbonButton
+    Friend WithEvents button_RibbonTab_Start_VideoSource_Channel_Up As System.Windows.Controls.Ribbon.RibbonButton
+    Friend WithEvents button_RibbonTab_Start_VideoSource_Resolution As System.Windows.Controls.Ribbon.RibbonButton
+    Friend WithEvents RibbonTab_Start_Audio As System.Windows.Controls.Ribbon.RibbonGroup
+    Friend WithEvents image_RibbonTab_Start_Audio As System.Windows.Controls.Image
+    Friend WithEvents checkbox_RibbonTab_Start_Audio_Mute As System.Windows.Controls.Ribbon.RibbonCheckBox
+    Friend WithEvents slider_RibbonTab_Start_Audio As System.Windows.Controls.Slider
+    Friend WithEvents cmdExpand As System.Windows.Controls.Ribbon.RibbonButton
+    Friend WithEvents cmdHelp As System.Windows.Controls.Ribbon.RibbonButton
+    Friend WithEvents listCurrentPictures As System.Windows.Controls.ListBox
+    Friend WithEvents TabSource As System.Windows.Controls.TabControl
+    Friend WithEvents Tab_Photo As System.Windows.Controls.TabItem
+    Friend WithEvents Tab_Photo_Image As System.Windows.Controls.Image
+    Friend WithEvents gridFoto As System.Windows.Controls.Grid
+    Friend WithEvents imgImage As System.Windows.Controls.Image
+    Friend WithEvents Tab_TV As System.Windows.Controls.TabItem
+    Friend WithEvents Tab_Photo_TV As System.Windows.Controls.Image
+    Friend WithEvents gridVideo As System.Windows.Controls.Grid
+    Friend WithEvents VideoMediaElement As System.Windows.Controls.MediaElement
+    Friend WithEvents WindowsFormsHost_TV As System.Windows.Forms.Integration.WindowsFormsHost
+    Friend WithEvents pictureBox_TV As System.Windows.Forms.PictureBox
+    Friend WithEvents labelSnapshot As System.Windows.Controls.TextBlock
+    Friend WithEvents imgPause As System.Windows.Controls.Image
+    Friend WithEvents StatusBar As System.Windows.Controls.Primitives.StatusBar
+    Friend WithEvents lblStatusbar_CurrentStatus As System.Windows.Controls.Label
+    Friend WithEvents lblStatusbar_WaitingReason As System.Windows.Controls.Label
+    Friend WithEvents ProgressBar As System.Windows.Controls.ProgressBar
+    Friend WithEvents imgStatusbar_LogIn_Lock As System.Windows.Controls.Image
+    Friend WithEvents lblStatusbar_LogIn_Status As System.Windows.Controls.Label
+
+    Public Sub New()
+        ' Dit aanroep is vereist door de designer.
+        InitializeComponent()
+        ' Voeg eventuele initialisaties toe na de InitializeComponent-aanroep.
+
+    End Sub
+
+#Region "MainWindow_Initialized"
+    ''' <summary>
+    ''' http://stackoverflow.com/questions/10705302/where-mainwindow-initialized-is-run
+    ''' http://www.codeproject.com/KB/tips/ApplicationAndOrWindowsSingleInstance.aspx
+    ''' </summary>
+    ''' <param name="sender"></param>
+    ''' <param name="e"></param>
+    Private Sub MainWindow_Initialized(sender As Object, e As EventArgs) Handles Me.Initialized
+        Try
+            ' The count includes this process, so more than one means another process with the
+            ' same name is already running. That copy receives the command line and this one ends
+            ' before showing any window.
+            If Process.GetProcessesByName(Process.GetCurrentProcess.ProcessName).Length > 1 Then
+                Try
+                    Dim strCommand As String = Trim(My.Application.MijnCommand.ToString)
+                    ' An empty command line is not sent; the second copy just exits.
+                    If Not (strCommand = String.Empty) Then
+                        Dim namedPipe As New NamedPipeManager(m_strNamedPipeName)
+                        ' The receiving copy must listen on the same pipe name, which both copies
+                        ' take from m_strNamedPipeName.
+                        namedPipe.Write(strCommand, 300)
+                    End If
+                    ' Environment.Exit does not return, so a second copy never reaches the
+                    ' database and registry steps at the end of this method.
+                    Environment.Exit(0)
+                Catch ex As Exception
+                    ' Exits even when sending fails, so a second copy never stays open beside the
+                    ' first, and its command line is then lost.
+                    Environment.Exit(0)
+                End Try
+            Else
+                ' The splash and command parsing happen only in the first copy. Commands from
+                ' later copies arrive through the named pipe instead.
+                My.Application.ShowSplash()
+                Dim sMijnCommand As String = Trim(My.Application.MijnCommand.ToString)
+                ParseMijnCommand(sMijnCommand, False)
+            End If
+        Catch ex As Exception
+            ' Only errors not caught by the inner Try reach here. The message names this method so
+            ' the source is clear.
+            Dim strExceptionMessage As String
+            strExceptionMessage = "MainWindow_Initialized" & Environment.NewLine & Environment.NewLine
+            strExceptionMessage += ex.Message
+
+            System.Windows.MessageBox.Show(Me,
+                   strExceptionMessage,
+                   CStr(System.Windows.Application.Current.Resources("applicationTitle")),
+                   System.Windows.MessageBoxButton.OK,
+                   System.Windows.MessageBoxImage.Information,
+                   System.Windows.MessageBoxResult.OK)
+        End Try
+
+        ' This runs after the Try block, so it also runs when an error was shown above. The
+        ' database path is set before the registry settings are read.
+        CurrentPath_Database()
+        GetRegistrySettings()
+    End Sub
+#End Region
+
+
+End Class
