@@ -129,7 +129,7 @@ Partial Public Class MainWindow
                             lblStatusbar_CurrentStatus.Content = "De snapshot wordt gemaakt... opslaan... niet gelukt"
                             labelSnapshot.Text = "De snapshot wordt gemaakt... opslaan... niet gelukt"
                             DoEvents()
-                            Threading.Thread.Sleep(200)
+                            System.Threading.Thread.Sleep(200)
                         End If
                         UpdateProgressBar(ProgressBar.Value + 1)
 
@@ -173,7 +173,7 @@ Partial Public Class MainWindow
                                     Else
                                         imgImage.Visibility = Visibility.Hidden
                                         labelSnapshot.Text = "De snapshot wordt gemaakt... opslaan... tonen niet gelukt"
-                                        Threading.Thread.Sleep(200)
+                                        System.Threading.Thread.Sleep(200)
                                     End If
                                 End With
                             End If

@@ -28,13 +28,13 @@ Imports System.Windows.Media.Animation
 Partial Public Class MainWindow
     Inherits Window
 
-    Private Const NonPrintableASCII_160 As String = Chr(160)   'Karakter 160 = Character.toString((char)160);
+    Private Const NonPrintableASCII_160 As String = ChrW(160)   'Karakter 160 = Character.toString((char)160);
     ''' <summary>
     ''' Character 160 is a non-breaking space, which keeps these words on one line. This text ends
     ''' with a non-breaking space, while the saved text ends with an ordinary space.
     ''' </summary>
-    Private Const SaveResult_NotSaved As String = Chr(160) & "Resultaat" & Chr(160) & "bevraging" & Chr(160)   ' 160 = NonBreakSpace
-    Private Const SaveResult_Saved As String = Chr(160) & "Resultaat" & Chr(160) & "bevraging opgeslagen "   ' 160 = NonBreakSpace
+    Private Const SaveResult_NotSaved As String = ChrW(160) & "Resultaat" & ChrW(160) & "bevraging" & ChrW(160)   ' 160 = NonBreakSpace
+    Private Const SaveResult_Saved As String = ChrW(160) & "Resultaat" & ChrW(160) & "bevraging opgeslagen "   ' 160 = NonBreakSpace
     Private ReadOnly m_strAppTitle As String = "MeldaVik Beeldcentrale"
 
     Private serviceFactory As WinTVPublic.ServiceFactory
@@ -111,78 +111,6 @@ Partial Public Class MainWindow
 
     Private PipeManager As NamedPipeManager = Nothing
     Private con As OleDbConnection = Nothing
-
-    Friend WithEvents MainWindowBeeldcentrale As MainWindow
-    Friend WithEvents LayoutRoot As System.Windows.Controls.Grid
-    Friend WithEvents Ribbon As System.Windows.Controls.Ribbon.Ribbon
-    Friend WithEvents RibbonQuickAccessToolBar1 As System.Windows.Controls.Ribbon.RibbonQuickAccessToolBar
-    Friend WithEvents RibbonApplicationMenu As System.Windows.Controls.Ribbon.RibbonApplicationMenu
-    Friend WithEvents RibbonApplicationMenu_About As System.Windows.Controls.Ribbon.RibbonButton
-    Friend WithEvents RibbonApplicationMenu_Close As System.Windows.Controls.Ribbon.RibbonButton
-    Friend WithEvents RibbonApplicationMenuMenuItem_Open As System.Windows.Controls.Ribbon.RibbonApplicationMenuItem
-    Friend WithEvents RibbonApplicationMenuMenuItem_Video As System.Windows.Controls.Ribbon.RibbonApplicationMenuItem
-    Friend WithEvents RibbonApplicationMenuMenuItem_Print As System.Windows.Controls.Ribbon.RibbonApplicationMenuItem
-    Friend WithEvents RibbonApplicationMenuMenuItem_Help_PDF As System.Windows.Controls.Ribbon.RibbonApplicationMenuItem
-    Friend WithEvents ribbonApplicationMenuMenuItem_Settings_Video_Picture As System.Windows.Controls.Ribbon.RibbonApplicationMenuItem
-    Friend WithEvents ribbonApplicationMenuMenuItem_Settings_Video_Status As System.Windows.Controls.Ribbon.RibbonApplicationMenuItem
-    Friend WithEvents ribbonApplicationMenuMenuItem_Settings_Channels As System.Windows.Controls.Ribbon.RibbonApplicationMenuItem
-    Friend WithEvents RibbonTab_Start As System.Windows.Controls.Ribbon.RibbonTab
-    Friend WithEvents RibbonTab_Start_File As System.Windows.Controls.Ribbon.RibbonGroup
-    Friend WithEvents button_RibbonTab_Start_File_Open As System.Windows.Controls.Ribbon.RibbonButton
-    Friend WithEvents button_RibbonTab_Start_File_Print As System.Windows.Controls.Ribbon.RibbonButton
-    Friend WithEvents button_RibbonTab_Start_File_Copy As System.Windows.Controls.Ribbon.RibbonButton
-    Friend WithEvents button_RibbonTab_Start_File_Paste As System.Windows.Controls.Ribbon.RibbonButton
-    Friend WithEvents button_RibbonTab_Start_File_Delete As System.Windows.Controls.Ribbon.RibbonButton
-    Friend WithEvents RibbonTab_Start_PictureCenter As System.Windows.Controls.Ribbon.RibbonGroup
-    Friend WithEvents image_RibbonTab_Start_PictureCenter_OnTop As System.Windows.Controls.Image
-    Friend WithEvents checkbox_RibbonTab_Start_PictureCenter_OnTop As System.Windows.Controls.Ribbon.RibbonCheckBox
-    Friend WithEvents RibbonTab_Start_SnapShot As System.Windows.Controls.Ribbon.RibbonGroup
-    Friend WithEvents button_RibbonTab_Start_SnapShot_Beginning As System.Windows.Controls.Ribbon.RibbonButton
-    Friend WithEvents button_RibbonTab_Start_SnapShot_Step_Back As System.Windows.Controls.Ribbon.RibbonButton
-    Friend WithEvents slider_RibbonTab_Start_Position As System.Windows.Controls.Slider
-    Friend WithEvents button_RibbonTab_Start_SnapShot_Step_Forward As System.Windows.Controls.Ribbon.RibbonButton
-    Friend WithEvents button_RibbonTab_Start_SnapShot_End As System.Windows.Controls.Ribbon.RibbonButton
-    Friend WithEvents button_RibbonTab_Start_SnapShot_Pause As System.Windows.Controls.Ribbon.RibbonButton
-    Friend WithEvents button_RibbonTab_Start_SnapShot_SnapShot As System.Windows.Controls.Ribbon.RibbonButton
-    Friend WithEvents button_RibbonTab_Start_SnapShot_Play As System.Windows.Controls.Ribbon.RibbonButton
-    Friend WithEvents txt_RibbonTab_Start_SnapShot_Duration As System.Windows.Controls.TextBlock
-    Friend WithEvents RibbonTab_Start_Record As System.Windows.Controls.Ribbon.RibbonGroup
-    Friend WithEvents button_RibbonTab_Start_Record_Record_Start As System.Windows.Controls.Ribbon.RibbonButton
-    Friend WithEvents button_RibbonTab_Start_Record_Record_Stop As System.Windows.Controls.Ribbon.RibbonButton
-    Friend WithEvents button_RibbonTab_Start_Record_OpenFile As System.Windows.Controls.Ribbon.RibbonButton
-    Friend WithEvents label_RibbonTab_Start_Record_Recording As System.Windows.Controls.TextBlock
-    Friend WithEvents RibbonTab_Start_VideoSource As System.Windows.Controls.Ribbon.RibbonGroup
-    Friend WithEvents button_RibbonTab_Start_VideoSource_Channel_Down As System.Windows.Controls.Ribbon.RibbonButton
-    Friend WithEvents combobox_RibbonTab_Start_VideoSource_Channels As System.Windows.Controls.ComboBox
-    Friend WithEvents button_RibbonTab_Start_VideoSource_Watch As System.Windows.Controls.Ribbon.RibbonButton
-    Friend WithEvents button_RibbonTab_Start_VideoSource_Channel_Up As System.Windows.Controls.Ribbon.RibbonButton
-    Friend WithEvents button_RibbonTab_Start_VideoSource_Resolution As System.Windows.Controls.Ribbon.RibbonButton
-    Friend WithEvents RibbonTab_Start_Audio As System.Windows.Controls.Ribbon.RibbonGroup
-    Friend WithEvents image_RibbonTab_Start_Audio As System.Windows.Controls.Image
-    Friend WithEvents checkbox_RibbonTab_Start_Audio_Mute As System.Windows.Controls.Ribbon.RibbonCheckBox
-    Friend WithEvents slider_RibbonTab_Start_Audio As System.Windows.Controls.Slider
-    Friend WithEvents cmdExpand As System.Windows.Controls.Ribbon.RibbonButton
-    Friend WithEvents cmdHelp As System.Windows.Controls.Ribbon.RibbonButton
-    Friend WithEvents listCurrentPictures As System.Windows.Controls.ListBox
-    Friend WithEvents TabSource As System.Windows.Controls.TabControl
-    Friend WithEvents Tab_Photo As System.Windows.Controls.TabItem
-    Friend WithEvents Tab_Photo_Image As System.Windows.Controls.Image
-    Friend WithEvents gridFoto As System.Windows.Controls.Grid
-    Friend WithEvents imgImage As System.Windows.Controls.Image
-    Friend WithEvents Tab_TV As System.Windows.Controls.TabItem
-    Friend WithEvents Tab_Photo_TV As System.Windows.Controls.Image
-    Friend WithEvents gridVideo As System.Windows.Controls.Grid
-    Friend WithEvents VideoMediaElement As System.Windows.Controls.MediaElement
-    Friend WithEvents WindowsFormsHost_TV As System.Windows.Forms.Integration.WindowsFormsHost
-    Friend WithEvents pictureBox_TV As System.Windows.Forms.PictureBox
-    Friend WithEvents labelSnapshot As System.Windows.Controls.TextBlock
-    Friend WithEvents imgPause As System.Windows.Controls.Image
-    Friend WithEvents StatusBar As System.Windows.Controls.Primitives.StatusBar
-    Friend WithEvents lblStatusbar_CurrentStatus As System.Windows.Controls.Label
-    Friend WithEvents lblStatusbar_WaitingReason As System.Windows.Controls.Label
-    Friend WithEvents ProgressBar As System.Windows.Controls.ProgressBar
-    Friend WithEvents imgStatusbar_LogIn_Lock As System.Windows.Controls.Image
-    Friend WithEvents lblStatusbar_LogIn_Status As System.Windows.Controls.Label
 
     Public Sub New()
         ' Dit aanroep is vereist door de designer.
