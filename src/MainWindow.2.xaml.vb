@@ -178,7 +178,7 @@ Partial Public Class MainWindow
                 If m_strLastTab = "1" AndAlso m_strLastChannel <> "" AndAlso
                    m_iLastIndexVideo > -1 Then    'start scherm is TV camera
 
-                    TabSource.SelectedIndex = 0
+                    TabSource.SelectedIndex = 1
                     RibbonTab_Start_SnapShot.Visibility = Visibility.Visible
                     RibbonTab_Start_Record.Visibility = Visibility.Visible
                     RibbonTab_Start_VideoSource.Visibility = Visibility.Visible
@@ -294,14 +294,14 @@ Partial Public Class MainWindow
 
     Private Sub MainWindow_SizeChanged(sender As Object, e As SizeChangedEventArgs) Handles Me.SizeChanged
         Try
-            ' Only tab index 1 has work on resize. The WinTV picture is told to fit the new host
-            ' size after the host is made visible, except while paused, when the pause image is
-            ' shown instead.
+            ' Only tab index 1 has work on resize, and only while live TV is the visible source.
+            ' The WinTV picture is told to fit the new host size after the host is made visible,
+            ' except while paused, when the pause image is shown instead.
             Select Case TabSource.SelectedIndex
                 Case 0
 
                 Case 1
-                    If liveTVServices_TV IsNot Nothing Then
+                    If liveTVServices_TV IsNot Nothing And m_bHauppauge_IsVisible Then
                         If m_bHauppauge_IsPaused = True Then
                             imgPause.Visibility = Visibility.Hidden
                             imgPause.Visibility = Visibility.Visible

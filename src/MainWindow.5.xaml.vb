@@ -512,6 +512,8 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub ComboBox_RibbonTab_Start_VideoSource_Channels_SelectionChanged(sender As Object, e As Controls.SelectionChangedEventArgs)
+        ' Channel -1/+1 have already switched the tuner before they move the selection.
+        If m_bNoRecurrency Then Exit Sub
         Try
             Mouse.OverrideCursor = System.Windows.Input.Cursors.Wait
             Dim selectedIndex As Integer = combobox_RibbonTab_Start_VideoSource_Channels.SelectedIndex

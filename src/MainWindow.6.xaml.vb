@@ -410,6 +410,7 @@ Partial Public Class MainWindow
                         Else
                             If (VideoMediaElement.Source <> New Uri(selectedPicture.Source_URL_FullPath, UriKind.RelativeOrAbsolute)) Then
                                 VideoMediaElement.Source = New Uri(selectedPicture.Source_URL_FullPath, UriKind.RelativeOrAbsolute)
+                                m_bMediaElement_IsPaused = False
                             Else
                                 ' Formatted with the current culture. For example, slider at 12
                                 ' and a 94.5-second clip gives "12/94,5 seconden" under a Dutch
@@ -499,6 +500,7 @@ Partial Public Class MainWindow
                             Else
                                 If (VideoMediaElement.Source <> New Uri(selectedPicture.Source_URL_FullPath, UriKind.RelativeOrAbsolute)) Then
                                     VideoMediaElement.Source = New Uri(selectedPicture.Source_URL_FullPath, UriKind.RelativeOrAbsolute)
+                                    m_bMediaElement_IsPaused = False
                                 Else
                                     txt_RibbonTab_Start_SnapShot_Duration.Text = (CType(slider_RibbonTab_Start_Position.Value, Integer)).ToString & "/" & VideoMediaElement.NaturalDuration.TimeSpan.TotalSeconds.ToString & " seconden"
                                 End If
@@ -639,7 +641,7 @@ Partial Public Class MainWindow
 
         If (touchPoint.Bounds.Left > 130) Then
             'We're hitting the verwijder-knop of de video/audio-knop
-            startPoint = Nothing
+            touchPoint = Nothing
         End If
 
         m_bIsDragging = False
@@ -674,6 +676,7 @@ Partial Public Class MainWindow
                         s(0) = selectedPicture.Source_URL_FullPath
                         dragData.SetData(DataFormats.FileDrop, s)
 
+                        cursorPosition = Me.PointToScreen(touchPoint.Position)
                         DragDrop.DoDragDrop(Me, dragData, DragDropEffects.Copy)
 
                         Try

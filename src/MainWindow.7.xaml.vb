@@ -91,14 +91,14 @@ Partial Public Class MainWindow
                 Loop
             End If
 
-            ' On failure, the timer and every tuner control are disabled and the method exits. The
-            ' Finally block still hides the progress bar and restores the cursor.
+            ' On failure, every tuner control is disabled and the method exits; the timer keeps
+            ' running for the file buttons. The Finally block still hides the progress bar and
+            ' restores the cursor.
             If liveTVServices_TV Is Nothing Then
                 pictureBox_TV.Visible = False
                 WindowsFormsHost_TV.Visibility = Visibility.Hidden
                 m_bHauppauge_IsVisible = False
                 m_bHauppauge_IsPlaying = False
-                dt.Stop()
                 slider_RibbonTab_Start_Audio.IsEnabled = False
                 checkbox_RibbonTab_Start_Audio_Mute.IsEnabled = False
                 button_RibbonTab_Start_VideoSource_Channel_Down.IsEnabled = False
@@ -307,6 +307,7 @@ Partial Public Class MainWindow
                 ' existing file. If _1 and _2 exist, the result ends in _3.
                 FileName = TempPictureURL_FullPath & Trim(Str(t)) & sFileNameExtension
             Loop While Dir$(FileName) <> ""
+            Directory.CreateDirectory(System.IO.Path.GetDirectoryName(FileName))
             Return FileName
         Catch ex As Exception
             Return String.Empty

@@ -383,7 +383,7 @@ Partial Public Class windowSettings
         Me.channelScanner.Stop()
         Me.channelScanner = Nothing
         Me.labelScanStatusText.Content = "Scannen gestopt. Druk op 'OK' om de kanalen op te slaan."
-        lblStatusBarAccesstext.Content = "Scannen gestopt. Druk op 'Stop scannen' om het scannen te herhalen of op 'OK' om het resultaat op te slaan."
+        lblStatusBarAccesstext.Content = "Scannen gestopt. Druk op 'Starten scannen' om het scannen te herhalen of op 'OK' om het resultaat op te slaan."
         WaitingProgressBar.Visibility = Visibility.Hidden
         WaitingProgressBar.IsIndeterminate = False
         ' Heractiveren combo-keuzelijsten:
