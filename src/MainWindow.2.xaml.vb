@@ -111,15 +111,13 @@ Partial Public Class MainWindow
                     channels = serviceFactory.GetAllChannels()
 
                     If channels.Count = 0 Then
-                        Dim strError As String = "Er zijn geen kanalen geactiveerd." & Environment.NewLine &
-                                                 "Activeer de kanalen in 'WinTV v8.5', of ga via <menu><Instellingen> naar de instellingen voor Hauppauge."
-                        MessageBox.Show(Me, strError, CType(Application.Current.Resources("applicationTitle"), String), MessageBoxButton.OK, MessageBoxImage.Information, MessageBoxResult.OK)
                         ' -1 means no channel is selected; the same value given to SelectedIndex
                         ' clears the combo.
                         channelIndex = -1
-                    Else
-                        bHauppauge = True
                     End If
+                    ' The factory answered, so the card is there. Without channels the setup below
+                    ' says so once, and <menu><Instellingen> stays open to scan for them.
+                    bHauppauge = True
 
                 Catch ex As Exception
                     ' Any exception from the WinTV factory or channel list lands here and hides
@@ -142,7 +140,6 @@ Partial Public Class MainWindow
 
             My.Application.CloseSplash()
 
-            bHauppauge = True
             If bHauppauge = True Then 'neem afbeelding van live video kanaal bevestigt
                 serviceFactory = WinTVPublic.ServiceFactory.GetInstance()
                 channels = serviceFactory.GetAllChannels()
@@ -391,6 +388,7 @@ Partial Public Class MainWindow
 
                 'Volume
                 regkey.SetValue("Volume", CInt(slider_RibbonTab_Start_Audio.Value))
+                regkey.Close()
             End If
         Catch
             Dim strError As String = "MainWindow_Closed: " + Err.Description

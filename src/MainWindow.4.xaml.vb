@@ -230,6 +230,7 @@ Partial Public Class MainWindow
                     ' Do none (error)
                 Else
                     imageTemp.Save(strPictureFileName, System.Drawing.Imaging.ImageFormat.Png) ' Use a format that provides a lossles compression
+                    imageTemp.Dispose()
                     Try
                         ' Loading into imgImage tests that the saved file reads as an image.
                         ' Only then is it added to the list.

@@ -27,6 +27,7 @@ Partial Public Class MainWindow
                         Dim graphics As System.Drawing.Graphics = System.Drawing.Graphics.FromHwnd(WindowsFormsHost_TV.Handle)
                         Dim dpiX As Double = graphics.DpiX
                         Dim dpiY As Double = graphics.DpiY
+                        graphics.Dispose()
                         Dim pageScale As Double = dpiX / 96
                         Dim elementSize As System.Drawing.Size = GetElementPixelSize(VideoMediaElement)
 
@@ -57,7 +58,7 @@ Partial Public Class MainWindow
                         ShowPictureFile(strPath)
                         ForceResize()
                     Catch ex As Exception
-                        ' nvt
+                        lblStatusbar_CurrentStatus.Content = "De snapshot is niet gemaakt"
                     End Try
                 Finally
                     ' Runs even if the capture failed, so the "being made" text never stays on the

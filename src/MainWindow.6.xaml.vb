@@ -37,9 +37,10 @@ Partial Public Class MainWindow
     Private Sub ListPictures_Drop(sender As Object, e As DragEventArgs)
         Try
             ' The flag is cleared by the first drop handler that sees it, which returns without
-            ' adding the item.
+            ' adding the item and marks the drop handled, so the bubbling Drop adds nothing either.
             If (m_bIsDragging = True) Then
                 m_bIsDragging = False
+                e.Handled = True
                 Exit Sub
             End If
 

@@ -54,12 +54,12 @@ Partial Public Class MainWindow
             Else
                 liveTVServices_TV.SetMute(True)
                 ' If the switch fails, the current service is stopped before the reference is
-                ' dropped.
+                ' dropped and a new one is started; after a switch the running service stays.
                 If liveTVServices_TV.SwitchToChannel(channel) = False Then
                     liveTVServices_TV.Stop()
                     liveTVServices_TV = Nothing
                 End If
-                liveTVServices_TV = serviceFactory.StartLiveTV(pictureBox_TV.Handle, channel)
+                If liveTVServices_TV Is Nothing Then liveTVServices_TV = serviceFactory.StartLiveTV(pictureBox_TV.Handle, channel)
             End If
 
             If liveTVServices_TV Is Nothing Then
@@ -252,6 +252,7 @@ Partial Public Class MainWindow
             Dim screenGraphics As Graphics = Graphics.FromHwnd(WindowsFormsHost_TV.Handle)
             Dim dpiX As Double = screenGraphics.DpiX
             Dim dpiY As Double = screenGraphics.DpiY
+            screenGraphics.Dispose()
             Dim scale As Double = dpiX / 96
             Dim videoSize As New System.Drawing.Size(player.NaturalVideoWidth, player.NaturalVideoHeight)
             ' Scale is the screen DPI over 96. For example, at 144 DPI a 640x480 video gives a
@@ -278,10 +279,12 @@ Partial Public Class MainWindow
             encoder.Frames.Add(snapshotFrame)
             fileName = GetTempPictureName(".png")
             outputStream = New FileStream(fileName, FileMode.Create)
-            encoder.Frames.Add(BitmapFrame.Create(snapshotFrame))
-            encoder.Save(outputStream)
-            outputStream.Close()
-            player.Close()
+            Try
+                encoder.Save(outputStream)
+            Finally
+                outputStream.Close()
+                player.Close()
+            End Try
             GetListBoxPicture_URL_FullPath = fileName
         Catch ex As Exception
             GetListBoxPicture_URL_FullPath = Nothing
@@ -443,6 +446,7 @@ Partial Public Class MainWindow
                 ' Saving the selected frame to a BMP stream and reloading it gives a single-frame
                 ' bitmap to draw.
                 currImage.Save(MemoryStr, ImageFormat.Bmp)
+                MemoryStr.Position = 0
                 Dim Bm As System.Drawing.Bitmap
                 Bm = Image.FromStream(MemoryStr)
                 Dim LeftMargin As Integer

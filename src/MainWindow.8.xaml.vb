@@ -26,8 +26,8 @@ Partial Public Class MainWindow
 #Region "File load, print"
     ''' <summary>
     ''' Prints imgImage. The "Microsoft Print to PDF" queue writes a numbered PDF to My Documents
-    ''' and opens it; any other queue receives the image element as it is laid out on screen. Every
-    ''' exception is swallowed, so a failed print gives no message.
+    ''' and opens it; any other queue receives the image element as it is laid out on screen. A
+    ''' failed print is shown in a message.
     ''' </summary>
     Private Sub PrintPictureFile()
         ' Afbeelding afdrukken
@@ -107,6 +107,8 @@ Partial Public Class MainWindow
                 End If
             End If
         Catch ex As Exception
+            Dim strError As String = ex.Message & Environment.NewLine & "PrintPictureFile."
+            MessageBox.Show(Me, strError, CType(Application.Current.Resources("applicationTitle"), String), MessageBoxButton.OK, MessageBoxImage.Information, MessageBoxResult.OK)
         Finally
         End Try
     End Sub
@@ -444,8 +446,8 @@ Partial Public Class MainWindow
 #Region "Start"
     ''' <summary>
     ''' Sets the position slider to the length of the loaded video, then starts playback. The loop
-    ''' polls NaturalDuration up to 26 times, 100 ms apart, which is about 2.6 seconds of blocking
-    ''' on the calling thread.
+    ''' polls NaturalDuration up to 26 times, 100 ms apart, for about 2.6 seconds, and lets the
+    ''' dispatcher run between polls so the media can finish opening.
     ''' </summary>
     Private Sub SetSlider_RibbonTab_Start_Position()
         Try
@@ -456,6 +458,7 @@ Partial Public Class MainWindow
 
             Dim iCount As Int64 = 0
             Do Until VideoMediaElement.NaturalDuration.HasTimeSpan Or iCount > 25
+                DoEvents()
                 Thread.Sleep(100)
                 iCount += 1
             Loop

@@ -225,7 +225,7 @@ Partial Public Class MainWindow
                         End If
                     ElseIf m_bHauppauge_IsPaused = True Then
                         imgPause.Visibility = Visibility.Visible
-                        liveTVServices_TV.SetMute(True)
+                        If liveTVServices_TV IsNot Nothing Then liveTVServices_TV.SetMute(True)
                     ElseIf m_bMediaElement_IsPlaying Then
                         If m_bMediaElement_IsPaused = False Then
                             Button_RibbonTab_Start_SnapShot_Play_Click(Nothing, Nothing)
