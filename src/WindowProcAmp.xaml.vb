@@ -115,7 +115,7 @@ Partial Public Class windowProcAmp
         Catch ex As Exception
         End Try
 
-        Me.DialogResult = True
+        Me.DialogResult = False
         Me.Close()
 
     End Sub

@@ -397,6 +397,8 @@ Partial Public Class windowSettings
         ' channelScanner to Nothing.
         If Me.channelScanner Is Nothing Then Return
         DoEvents()
+        ' Stop scannen may have run inside DoEvents and released the scanner.
+        If Me.channelScanner Is Nothing Then Return
 
         ' De ListView wordt per seconde ververst met oplijsten huidige gevonden nieuwe kanalen.
         ' https://msdn.microsoft.com/en-us/library/windows/apps/windows.ui.xaml.controls.listview
