@@ -685,7 +685,7 @@ Partial Public Class MainWindow
                         Catch ex As Exception
                         End Try
 
-                        startPoint = Nothing
+                        touchPoint = Nothing
 
                         m_bHasBeenDropped = True
                     End If
