@@ -52,10 +52,10 @@ Partial Public Class MainWindow
                     Dim strExtension As String = ".pdf"
 
                     Dim strFileName As String = String.Empty
-                    Dim lngNumber As Integer = 0
+                    Dim iNumber As Integer = 0
                     Do
-                        lngNumber += 1
-                        strFileName = strPath & "\" & strBasename & Trim(Str(lngNumber)) & strExtension
+                        iNumber += 1
+                        strFileName = strPath & "\" & strBasename & Trim(Str(iNumber)) & strExtension
                     Loop While Dir(strFileName) <> vbNullString
                     ' From here on strBasename holds the full path of the PDF, not the base name.
                     strBasename = strFileName

@@ -137,7 +137,7 @@ Partial Public Class MainWindow
 
             ' Tab headers always use the large set.
             Tab_Photo_Image.Source = New BitmapImage(New Uri("Images/picturemanager_" & m_strLargeImageSource & ".png", UriKind.Relative))
-            Tab_Photo_TV.Source = New BitmapImage(New Uri("Images/video_camera_" & m_strLargeImageSource & ".png", UriKind.Relative))
+            Tab_TV_Image.Source = New BitmapImage(New Uri("Images/video_camera_" & m_strLargeImageSource & ".png", UriKind.Relative))
 
             SetAudioEnabled()
 

@@ -63,10 +63,10 @@ Partial Public Class MainWindow
             listCurrentPictures.ItemsSource = currentPictures
 
             'imgLoading
-            dt = New DispatcherTimer()
-            AddHandler dt.Tick, AddressOf DispatcherTimer_Tick
-            dt.Interval = New TimeSpan(0, 0, 1)
-            dt.Start()
+            statusTimer = New DispatcherTimer()
+            AddHandler statusTimer.Tick, AddressOf DispatcherTimer_Tick
+            statusTimer.Interval = New TimeSpan(0, 0, 1)
+            statusTimer.Start()
         Catch ex As Exception
             Dim strError As String = ex.Message & Environment.NewLine &
                                      "MainWindow_Loaded. Stap 1."

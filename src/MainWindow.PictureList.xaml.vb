@@ -48,7 +48,7 @@ Partial Public Class MainWindow
             lblStatusbar_CurrentStatus.Content = "Kopiëren fotobestand..."
 
             ' Sleep Default Parameters 
-            Dim s() As String = Nothing
+            Dim droppedFiles() As String = Nothing
             Dim bFound As Boolean = False
 
             ' A drag carrying plain text is ignored even if it also carries a bitmap or files. A
@@ -61,9 +61,9 @@ Partial Public Class MainWindow
                     Dim strPath As String = GetTempPictureName(".bmp")
 
                     Using outputStream As New FileStream(strPath, FileMode.Create)
-                        Dim pbe As New BmpBitmapEncoder()
-                        pbe.Frames.Add(BitmapFrame.Create(droppedBitmap))
-                        pbe.Save(outputStream)
+                        Dim bmpEncoder As New BmpBitmapEncoder()
+                        bmpEncoder.Frames.Add(BitmapFrame.Create(droppedBitmap))
+                        bmpEncoder.Save(outputStream)
                     End Using
 
                     Dim bIsPicture As Boolean = False
@@ -85,16 +85,16 @@ Partial Public Class MainWindow
                         lblStatusbar_CurrentStatus.Content = "Het bestand bevat geen afbeelding"
                     End If
                 ElseIf e.Data.GetDataPresent(DataFormats.FileDrop) Then
-                    s = CType(e.Data.GetData(DataFormats.FileDrop), String())
+                    droppedFiles = CType(e.Data.GetData(DataFormats.FileDrop), String())
 
-                    If s Is Nothing Then
+                    If droppedFiles Is Nothing Then
                         Dim msg As String = "Het bestandsformaat is niet geldig."
                         MessageBox.Show(Me, msg, CType(Application.Current.Resources("applicationTitle"), String), MessageBoxButton.OK, MessageBoxImage.Information, MessageBoxResult.OK)
                         ' Exit Sub inside Try still runs the Finally block, so the cursor and
                         ' status text are reset on this path too.
                         Exit Sub
                     Else
-                        For Each strPicturePath As String In s
+                        For Each strPicturePath As String In droppedFiles
                             Dim bIsPicture As Boolean = False
                             Dim strType As String = "Foto"
                             Dim picImage As BitmapImage = Nothing

@@ -126,7 +126,7 @@ Partial Public Class MainWindow
             pictureBox_TV.Visible = True
             WindowsFormsHost_TV.Visibility = Visibility.Visible
             m_bMediaElement_IsVisible = False
-            dt.Start()
+            statusTimer.Start()
             slider_RibbonTab_Start_Audio.IsEnabled = True
             checkbox_RibbonTab_Start_Audio_Mute.IsEnabled = True
             button_RibbonTab_Start_VideoSource_Channel_Down.IsEnabled = True
@@ -178,12 +178,12 @@ Partial Public Class MainWindow
         End Try
     End Sub
 
-#Region "Function FineAncestor"
+#Region "Function FindAncestor"
     ''' <summary>
     ''' This tests current itself first, then walks the visual parents. It returns Nothing when the
     ''' root is reached without a match.
     ''' </summary>
-    Private Function FindAnchestor(Of T As DependencyObject)(ByVal current As DependencyObject) As T
+    Private Function FindAncestor(Of T As DependencyObject)(ByVal current As DependencyObject) As T
         ' check if this is the end of the tree
         Do
             If TypeOf current Is T Then
@@ -301,14 +301,14 @@ Partial Public Class MainWindow
             ' The name combines the ApplicationData folder, a fixed subfolder and a year_month_day
             ' prefix, so numbering starts again each day.
             TempPictureURL_FullPath = TempPictureURL_FullPath & "\MeldaVik\Database Test\TempPictures\MeldaVik_Snapshot_" & Year(Now).ToString & "_" & Format(Month(Now), "00") & "_" & Format(Microsoft.VisualBasic.DateAndTime.Day(Now), "00") & "_"
-            Dim t As Integer = 0
+            Dim iNumber As Integer = 0
             Dim FileName As String
             Do
-                t = t + 1
+                iNumber = iNumber + 1
                 ' Str puts a leading space before positive numbers, and Trim removes it. The
                 ' counter restarts at 1 on every call and stops at the first number with no
                 ' existing file. If _1 and _2 exist, the result ends in _3.
-                FileName = TempPictureURL_FullPath & Trim(Str(t)) & sFileNameExtension
+                FileName = TempPictureURL_FullPath & Trim(Str(iNumber)) & sFileNameExtension
             Loop While Dir$(FileName) <> ""
             Directory.CreateDirectory(System.IO.Path.GetDirectoryName(FileName))
             Return FileName
@@ -428,10 +428,10 @@ Partial Public Class MainWindow
         m_iCurrentPage = 0
 
         ' Selecteer brondocument:
-        Dim zipPicture As CurrentPicture = DirectCast(listCurrentPictures.SelectedItem, CurrentPicture)
+        Dim printedPicture As CurrentPicture = DirectCast(listCurrentPictures.SelectedItem, CurrentPicture)
 
         ' Image.FromFile keeps the file open for as long as currImage is alive.
-        currImage = Image.FromFile(zipPicture.ListBoxPicture_URL_FullPath)
+        currImage = Image.FromFile(printedPicture.ListBoxPicture_URL_FullPath)
 
     End Sub
 
@@ -546,8 +546,8 @@ Partial Public Class MainWindow
             ' Topmost is off while the modal settings dialog is open. The Finally block sets it
             ' back from the checkbox.
             Me.Topmost = False
-            Dim MySettings As New windowSettings
-            MySettings.ShowDialog()
+            Dim settingsWindow As New windowSettings
+            settingsWindow.ShowDialog()
             ' The channel list is rebuilt from the service factory after the dialog closes. The
             ' previous index is reselected only if it is still in range.
             combobox_RibbonTab_Start_VideoSource_Channels.Items.Clear()

@@ -16,7 +16,7 @@ Partial Public Class MainWindow
     ' ------------------------------------------------------------------------------------------
     Friend Function CurrentPath_Database() As String
 
-        Dim strDatabaseName As String = String.Empty
+        Dim strDatabaseDirectory As String = String.Empty
         Dim strPathAndDatabaseName As String = String.Empty
         ' GetRegistrySettings builds all its key names from m_strRegistryPath, so this function
         ' must run first. If it has not run, the field is Nothing and "FormHauppauge" becomes a
@@ -120,17 +120,17 @@ Partial Public Class MainWindow
                 ' marks a test environment. Each branch strips the file name and keeps the
                 ' trailing backslash, e.g. "C:\Data\MeldaVik.mdb" becomes "C:\Data\".
                 If InStr(strPathAndDatabaseName, "MeldaVik.mdb") <> 0 Then
-                    strDatabaseName = Replace(strPathAndDatabaseName, "\MeldaVik.mdb", "\")
+                    strDatabaseDirectory = Replace(strPathAndDatabaseName, "\MeldaVik.mdb", "\")
 
                 ElseIf InStr(strPathAndDatabaseName, "MeldaVik.accdb") <> 0 Then
-                    strDatabaseName = Replace(strPathAndDatabaseName, "\MeldaVik.accdb", "\")
+                    strDatabaseDirectory = Replace(strPathAndDatabaseName, "\MeldaVik.accdb", "\")
 
                 ElseIf InStr(strPathAndDatabaseName, "MeldaVikSQL.mdf") <> 0 Then
-                    strDatabaseName = Replace(strPathAndDatabaseName, "\MeldaVikSQL.mdf", "\")
+                    strDatabaseDirectory = Replace(strPathAndDatabaseName, "\MeldaVikSQL.mdf", "\")
                 Else
                     ' Any other file name returns the AppData test folder, even though the
                     ' connection string still points to the registry path.
-                    strDatabaseName = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData).ToString & "\MeldaVik\Database Test\"
+                    strDatabaseDirectory = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData).ToString & "\MeldaVik\Database Test\"
                 End If
 
             Else
@@ -141,22 +141,22 @@ Partial Public Class MainWindow
                 ' These branches give the same folder results as the test branches; the only
                 ' difference is m_bIsProduction.
                 If InStr(strPathAndDatabaseName, "MeldaVik.mdb") <> 0 Then
-                    strDatabaseName = Replace(strPathAndDatabaseName, "\MeldaVik.mdb", "\")
+                    strDatabaseDirectory = Replace(strPathAndDatabaseName, "\MeldaVik.mdb", "\")
 
                 ElseIf InStr(strPathAndDatabaseName, "MeldaVik.accdb") <> 0 Then
-                    strDatabaseName = Replace(strPathAndDatabaseName, "\MeldaVik.accdb", "\")
+                    strDatabaseDirectory = Replace(strPathAndDatabaseName, "\MeldaVik.accdb", "\")
 
                 ElseIf InStr(strPathAndDatabaseName, "MeldaVikSQL.mdf") <> 0 Then
-                    strDatabaseName = Replace(strPathAndDatabaseName, "\MeldaVikSQL.mdf", "\")
+                    strDatabaseDirectory = Replace(strPathAndDatabaseName, "\MeldaVikSQL.mdf", "\")
 
                 Else
-                    strDatabaseName = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData).ToString & "\MeldaVik\Database Test\"
+                    strDatabaseDirectory = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData).ToString & "\MeldaVik\Database Test\"
                 End If
 
             End If
 
         Catch ex As Exception
-            ' After an exception the function returns whatever strDatabaseName held at that point,
+            ' After an exception the function returns whatever strDatabaseDirectory held at that point,
             ' which is String.Empty when the failure happened before the folder was derived.
             Dim strMessage = "CurrentPath_Database Fout: " & ex.Message
             MessageBox.Show(Me, strMessage, Application.Current.Resources("applicationTitle"), MessageBoxButton.OK, MessageBoxImage.Information, MessageBoxResult.OK)
@@ -164,7 +164,7 @@ Partial Public Class MainWindow
 
         ' Geeft het (actieve) pad van de databases terug
         ' (kan zijn: ...Beeldcentrale\ of ...MeldaVik\Database Test)
-        Return strDatabaseName
+        Return strDatabaseDirectory
 
     End Function
 
@@ -184,17 +184,17 @@ Partial Public Class MainWindow
                 Dim bIsMute As Boolean = False
                 ' 25 is also the fallback used below when the stored volume is outside the
                 ' slider's range.
-                Dim lVolume As Integer = 25
-                Dim strDirectory As Environment.SpecialFolder
-                strDirectory = Environment.SpecialFolder.Desktop
+                Dim iVolume As Integer = 25
+                Dim specialFolder As Environment.SpecialFolder
+                specialFolder = Environment.SpecialFolder.Desktop
 
                 ' Haalt Mijn afbeeldingen en Mijn video's op
-                strDirectory = Environment.SpecialFolder.MyPictures
+                specialFolder = Environment.SpecialFolder.MyPictures
                 ' My Pictures and My Videos are only defaults; they are replaced below when
                 ' LastSearchPath or LastVideoPath is stored.
-                m_strLastSearchPath = Environment.GetFolderPath(strDirectory)
-                strDirectory = Environment.SpecialFolder.MyVideos
-                m_strLastVideoPath = Environment.GetFolderPath(strDirectory)
+                m_strLastSearchPath = Environment.GetFolderPath(specialFolder)
+                specialFolder = Environment.SpecialFolder.MyVideos
+                m_strLastVideoPath = Environment.GetFolderPath(specialFolder)
 
                 Dim regFormHauppauge As Microsoft.Win32.RegistryKey = My.Computer.Registry.CurrentUser.CreateSubKey(m_strRegistryPath & "FormHauppauge")
 
@@ -235,7 +235,7 @@ Partial Public Class MainWindow
                     End If
 
                     If My.Computer.Registry.CurrentUser.OpenSubKey(m_strRegistryPath & "FormHauppauge").GetValue("Volume") IsNot Nothing Then
-                        lVolume = CInt(My.Computer.Registry.CurrentUser.OpenSubKey(m_strRegistryPath & "FormHauppauge").GetValue("Volume").ToString())
+                        iVolume = CInt(My.Computer.Registry.CurrentUser.OpenSubKey(m_strRegistryPath & "FormHauppauge").GetValue("Volume").ToString())
                     End If
 
                     If My.Computer.Registry.CurrentUser.OpenSubKey(m_strRegistryPath & "FormHauppauge").GetValue("LastSearchPath") IsNot Nothing Then
@@ -323,8 +323,8 @@ Partial Public Class MainWindow
                 m_bIsMute = bIsMute
 
                 ' Bepaalt de audio-sterkte
-                If lVolume >= slider_RibbonTab_Start_Audio.Minimum And lVolume <= slider_RibbonTab_Start_Audio.Maximum Then
-                    slider_RibbonTab_Start_Audio.Value = lVolume
+                If iVolume >= slider_RibbonTab_Start_Audio.Minimum And iVolume <= slider_RibbonTab_Start_Audio.Maximum Then
+                    slider_RibbonTab_Start_Audio.Value = iVolume
                 Else
                     slider_RibbonTab_Start_Audio.Value = 25
                 End If
@@ -535,17 +535,17 @@ Partial Public Class MainWindow
                 ' The PDF is only looked up in the AppData test folder, whatever the environment.
                 ' A missing folder throws and reaches the Catch below, which shows the same
                 ' not-found message.
-                Dim filpaths() As String = System.IO.Directory.GetFiles(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\MeldaVik\Database Test\MeldaVikDocuments\", "MeldaVik - Beeldcentrale.pdf")
+                Dim filePaths() As String = System.IO.Directory.GetFiles(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\MeldaVik\Database Test\MeldaVikDocuments\", "MeldaVik - Beeldcentrale.pdf")
 
-                If filpaths.Length = 0 Then
+                If filePaths.Length = 0 Then
                     Dim strMessage As String = "Het bestand 'MeldaVik - Beeldcentrale.pdf' is niet gevonden"
                     MessageBox.Show(Me, strMessage, Application.Current.Resources("applicationTitle"), MessageBoxButton.OK, MessageBoxImage.Information, MessageBoxResult.OK)
                 Else
 
                     ' The pattern has no wildcards, so only a file with exactly this name matches;
                     ' it opens in its associated program.
-                    For Each f In filpaths
-                        Process.Start(f)
+                    For Each pdfFile In filePaths
+                        Process.Start(pdfFile)
 
                     Next
 

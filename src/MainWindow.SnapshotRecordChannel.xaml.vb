@@ -42,11 +42,11 @@ Partial Public Class MainWindow
                         ' RenderTargetBitmap draws the visual at its layout offset, so the element
                         ' is arranged at the origin with its pixel size, rendered, and then put
                         ' back into the bounds saved here.
-                        Dim tempRect As Rect = Media.VisualTreeHelper.GetDescendantBounds(el)
+                        Dim originalBounds As Rect = Media.VisualTreeHelper.GetDescendantBounds(el)
                         Dim correctSize As Rect = New Rect(New Size(elementSize.Width, elementSize.Height))
                         el.Arrange(correctSize)
                         bitmapSource.Render(VideoMediaElement)
-                        el.Arrange(tempRect)
+                        el.Arrange(originalBounds)
 
                         Dim strPath As String = GetTempPictureName(".bmp")
                         Using fileStream As IO.FileStream = New System.IO.FileStream(strPath, IO.FileMode.Create)
@@ -102,20 +102,20 @@ Partial Public Class MainWindow
                     Try
                         ' update screen
                         ' 1. video
-                        Dim lOK As Boolean = False
+                        Dim bImageLoaded As Boolean = False
                         Try
-                            ' lOK only becomes true if the captured file can be loaded as an
+                            ' bImageLoaded only becomes true if the captured file can be loaded as an
                             ' image.
                             imgImage.Source = New System.Windows.Media.Imaging.BitmapImage(New Uri(strPath))
-                            lOK = True
+                            bImageLoaded = True
                         Catch ex As Exception
                             ' nvt
                         End Try
 
                         ' list the picture
-                        Dim lSnapShotAdded As Boolean = False
+                        Dim bSnapShotAdded As Boolean = False
 
-                        If lOK Then
+                        If bImageLoaded Then
                             currentPictures.Add(New Request.CurrentPicture With {
                                 .ListBoxPicture_URL_FullPath = strPath,
                                 .Source_URL_FullPath = strPath,
@@ -125,7 +125,7 @@ Partial Public Class MainWindow
                             lblStatusbar_CurrentStatus.Content = "De snapshot wordt gemaakt... opslaan... gereed"
                             labelSnapshot.Text = "De snapshot wordt gemaakt... opslaan... gereed"
                             DoEvents()
-                            lSnapShotAdded = True
+                            bSnapShotAdded = True
                         Else
                             lblStatusbar_CurrentStatus.Content = "De snapshot wordt gemaakt... opslaan... niet gelukt"
                             labelSnapshot.Text = "De snapshot wordt gemaakt... opslaan... niet gelukt"
@@ -135,9 +135,9 @@ Partial Public Class MainWindow
                         UpdateProgressBar(ProgressBar.Value + 1)
 
                         ' Comparison binds tighter than Not in Visual Basic, so this reads Not
-                        ' (lSnapShotAdded = False) and the list is only updated when the picture
+                        ' (bSnapShotAdded = False) and the list is only updated when the picture
                         ' was added.
-                        If Not lSnapShotAdded = False Then
+                        If Not bSnapShotAdded = False Then
                             If currentPictures.Count > 0 Then
                                 With listCurrentPictures
                                     labelSnapshot.Text = "De snapshot wordt gemaakt... opslaan... tonen..."

@@ -28,7 +28,7 @@ Imports System.Windows.Media.Animation
 Partial Public Class MainWindow
     Inherits Window
 
-    Private Const NonPrintableASCII_160 As String = ChrW(160)   'Karakter 160 = Character.toString((char)160);
+    Private Const NonBreakingSpace As String = ChrW(160)   'Karakter 160 = Character.toString((char)160);
     ''' <summary>
     ''' Character 160 is a non-breaking space, which keeps these words on one line. This text ends
     ''' with a non-breaking space, while the saved text ends with an ordinary space.
@@ -40,7 +40,7 @@ Partial Public Class MainWindow
     Private serviceFactory As WinTVPublic.ServiceFactory
     Private liveTVServices_TV As WinTVPublic.LiveTVServices = Nothing
 
-    Private dt As DispatcherTimer = Nothing
+    Private statusTimer As DispatcherTimer = Nothing
 
     Private channels As List(Of TVServices.Core.Channel)
     Private currentPictures As ObservableCollection(Of CurrentPicture) = Nothing

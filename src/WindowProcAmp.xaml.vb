@@ -73,20 +73,20 @@ Partial Public Class windowProcAmp
                 sliders(index).Visibility = Visibility.Hidden
             Next
 
-            Dim index1 As Integer = 0
+            Dim rowIndex As Integer = 0
 
             For Each control In controls
 
-                textBlocks(index1).Text = control
-                textBlocks(index1).Visibility = Visibility.Visible
-                sliders(index1).Value = procAmp.GetControlValue(control)
-                sliders(index1).Visibility = Visibility.Visible
+                textBlocks(rowIndex).Text = control
+                textBlocks(rowIndex).Visibility = Visibility.Visible
+                sliders(rowIndex).Value = procAmp.GetControlValue(control)
+                sliders(rowIndex).Visibility = Visibility.Visible
                 ' The ValueChanged handler sends this control name to the device.
-                sliders(index1).Tag = control
+                sliders(rowIndex).Tag = control
 
-                index1 += 1
+                rowIndex += 1
 
-                If index1 = 5 Then
+                If rowIndex = 5 Then
                     Exit For
                 End If
 
@@ -172,16 +172,16 @@ Partial Public Class windowProcAmp
 
         Try
 
-            Dim index1 As Integer = 0
+            Dim rowIndex As Integer = 0
 
             For Each control In controls
                 procAmp.SetControlDefaultValue(control)
                 ' Assigning Value fires ValueChanged, which writes the value back to the device.
-                sliders(index1).Value = procAmp.GetControlValue(control)
+                sliders(rowIndex).Value = procAmp.GetControlValue(control)
 
-                index1 += 1
+                rowIndex += 1
 
-                If index1 = 5 Then
+                If rowIndex = 5 Then
                     Exit For
                 End If
             Next

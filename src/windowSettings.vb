@@ -20,7 +20,7 @@ Partial Public Class windowSettings
     Dim scannerDVBS As WinTVPublic.Scanner.ChannelScanDVBS = Nothing
     Dim satelliteNames As List(Of String) = Nothing
     Public Property CurrentChannels As ObservableCollection(Of ChannelInformation)
-    Dim dt As New DispatcherTimer
+    Dim scanTimer As New DispatcherTimer
 
     Private Sub ScanForm_Load(sender As Object, e As EventArgs) Handles Me.Loaded
         Try
@@ -125,11 +125,11 @@ Partial Public Class windowSettings
             Me.comboBoxCountry.SelectedIndex = 0
 
             Try
-                AddHandler dt.Tick, AddressOf DispatcherTimer_Tick
+                AddHandler scanTimer.Tick, AddressOf DispatcherTimer_Tick
                 ' The timer ticks once per second, since TimeSpan(0, 0, 1) is hours, minutes,
                 ' seconds. It stays stopped until a scan starts.
-                dt.Interval = New TimeSpan(0, 0, 1)
-                dt.Stop()
+                scanTimer.Interval = New TimeSpan(0, 0, 1)
+                scanTimer.Stop()
             Catch ex As Exception
                 Dim message As String = ex.Message : message = message + System.Environment.NewLine
                 ' The step text in the message tells the timer setup apart from the rest of Load.
@@ -288,7 +288,7 @@ Partial Public Class windowSettings
             If channelScanner IsNot Nothing Then
                 ' The timer stops before the scanner, so no tick polls a scanner that is being
                 ' stopped and released.
-                dt.Stop()
+                scanTimer.Stop()
                 channelScanner.Stop()
                 channelScanner = Nothing
             End If
@@ -316,7 +316,7 @@ Partial Public Class windowSettings
                     ' C-Band Linear: 5150, 5950, 5950
                     ' C-Band Circular: 5150, 5750, 5750
 
-                    If Me.radioButtonDisecq10.IsChecked Then
+                    If Me.radioButtonDiseqc10.IsChecked Then
                         ' Dish slots 0 to 3 map to rows A to D. With the default texts, dish A
                         ' gets 9750, 11700 and 10600. Integer.Parse throws on empty or non-numeric
                         ' LOF text; the Catch below then shows the message and Start is never
@@ -326,7 +326,7 @@ Partial Public Class windowSettings
                         scannerDVBS.Configure_LNB(2, comboBoxSatNamesC.Text, Integer.Parse(textBoxLOF1C.Text), Integer.Parse(textBoxLOFSwitchC.Text), Integer.Parse(textBoxLOF2C.Text), 1)
                         scannerDVBS.Configure_LNB(3, comboBoxSatNamesD.Text, Integer.Parse(textBoxLOF1D.Text), Integer.Parse(textBoxLOFSwitchD.Text), Integer.Parse(textBoxLOF2D.Text), 1)
                         scannerDVBS.Configure_LNBs(TVServices.Core.BoardSourceDVBS.DiseqcType.Diseqc10)
-                    ElseIf Me.radioButtonDisecqSimple.IsChecked Then
+                    ElseIf Me.radioButtonDiseqcSimple.IsChecked Then
                         scannerDVBS.Configure_LNB(0, comboBoxSatNamesA.Text, Integer.Parse(textBoxLOF1A.Text), Integer.Parse(textBoxLOFSwitchA.Text), Integer.Parse(textBoxLOF2A.Text), 1)
                         scannerDVBS.Configure_LNB(1, comboBoxSatNamesB.Text, Integer.Parse(textBoxLOF1B.Text), Integer.Parse(textBoxLOFSwitchB.Text), Integer.Parse(textBoxLOF2B.Text), 1)
                         scannerDVBS.Configure_LNBs(TVServices.Core.BoardSourceDVBS.DiseqcType.Simple_A_B)
@@ -358,7 +358,7 @@ Partial Public Class windowSettings
                 If channelScanner IsNot Nothing Then
                     ' The timer starts only after Start, so the first tick polls a running scan.
                     channelScanner.Start()
-                    dt.Start()
+                    scanTimer.Start()
                 End If
 
                 DoEvents()
@@ -379,7 +379,7 @@ Partial Public Class windowSettings
         If Me.channelScanner Is Nothing Then Return
         ' This uses the same order as ButtonStartScan_Click: timer first, then scanner. Channels
         ' found so far stay in CurrentChannels, so OK can still save them.
-        dt.Stop()
+        scanTimer.Stop()
         Me.channelScanner.Stop()
         Me.channelScanner = Nothing
         Me.labelScanStatusText.Content = "Scannen gestopt. Druk op 'OK' om de kanalen op te slaan."
@@ -436,7 +436,7 @@ Partial Public Class windowSettings
             lblStatusBarAccesstext.Content = labelScanStatusText.Content
             WaitingProgressBar.Visibility = Visibility.Hidden
             WaitingProgressBar.IsIndeterminate = False
-            dt.Stop()
+            scanTimer.Stop()
 
             channelScanner.Stop()
             channelScanner = Nothing
@@ -524,54 +524,54 @@ Partial Public Class windowSettings
         End Try
     End Sub
     ' DVB-S scannen: procedure voor de verschillende satellietschotels.
-    Private Sub ShowDVBSDetails_SatA(ByVal bShow As Visibility)
-        labelA.Visibility = bShow
-        comboBoxSatNamesA.Visibility = bShow
-        textBoxLOF1A.Visibility = bShow
-        textBoxLOFSwitchA.Visibility = bShow
-        textBoxLOF2A.Visibility = bShow
+    Private Sub ShowDVBSDetails_SatA(ByVal detailsVisibility As Visibility)
+        labelA.Visibility = detailsVisibility
+        comboBoxSatNamesA.Visibility = detailsVisibility
+        textBoxLOF1A.Visibility = detailsVisibility
+        textBoxLOFSwitchA.Visibility = detailsVisibility
+        textBoxLOF2A.Visibility = detailsVisibility
     End Sub
-    Private Sub ShowDVBSDetails_SatB(ByVal bShow As Visibility)
-        labelB.Visibility = bShow
-        comboBoxSatNamesB.Visibility = bShow
-        textBoxLOF1B.Visibility = bShow
-        textBoxLOFSwitchB.Visibility = bShow
-        textBoxLOF2B.Visibility = bShow
+    Private Sub ShowDVBSDetails_SatB(ByVal detailsVisibility As Visibility)
+        labelB.Visibility = detailsVisibility
+        comboBoxSatNamesB.Visibility = detailsVisibility
+        textBoxLOF1B.Visibility = detailsVisibility
+        textBoxLOFSwitchB.Visibility = detailsVisibility
+        textBoxLOF2B.Visibility = detailsVisibility
     End Sub
-    Private Sub ShowDVBSDetails_SatC(ByVal bShow As Visibility)
-        labelC.Visibility = bShow
-        comboBoxSatNamesC.Visibility = bShow
-        textBoxLOF1C.Visibility = bShow
-        textBoxLOFSwitchC.Visibility = bShow
-        textBoxLOF2C.Visibility = bShow
+    Private Sub ShowDVBSDetails_SatC(ByVal detailsVisibility As Visibility)
+        labelC.Visibility = detailsVisibility
+        comboBoxSatNamesC.Visibility = detailsVisibility
+        textBoxLOF1C.Visibility = detailsVisibility
+        textBoxLOFSwitchC.Visibility = detailsVisibility
+        textBoxLOF2C.Visibility = detailsVisibility
     End Sub
-    Private Sub ShowDVBSDetails_SatD(ByVal bShow As Visibility)
-        labelD.Visibility = bShow
-        comboBoxSatNamesD.Visibility = bShow
-        textBoxLOF1D.Visibility = bShow
-        textBoxLOFSwitchD.Visibility = bShow
-        textBoxLOF2D.Visibility = bShow
+    Private Sub ShowDVBSDetails_SatD(ByVal detailsVisibility As Visibility)
+        labelD.Visibility = detailsVisibility
+        comboBoxSatNamesD.Visibility = detailsVisibility
+        textBoxLOF1D.Visibility = detailsVisibility
+        textBoxLOFSwitchD.Visibility = detailsVisibility
+        textBoxLOF2D.Visibility = detailsVisibility
     End Sub
-    Private Sub RadioButtonDisecqNone_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub RadioButtonDiseqcNone_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
         ' None shows row A only, Simple shows rows A and B, and DiSEqC 1.0 shows all four. These
         ' are the same counts ButtonStartScan_Click configures.
-        If Me.radioButtonDisecqNone.IsChecked Then
+        If Me.radioButtonDiseqcNone.IsChecked Then
             ShowDVBSDetails_SatA(System.Windows.Visibility.Visible)
             ShowDVBSDetails_SatB(System.Windows.Visibility.Hidden)
             ShowDVBSDetails_SatC(System.Windows.Visibility.Hidden)
             ShowDVBSDetails_SatD(System.Windows.Visibility.Hidden)
         End If
     End Sub
-    Private Sub RadioButtonDisecqSimple_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        If Me.radioButtonDisecqSimple.IsChecked Then
+    Private Sub RadioButtonDiseqcSimple_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        If Me.radioButtonDiseqcSimple.IsChecked Then
             ShowDVBSDetails_SatA(System.Windows.Visibility.Visible)
             ShowDVBSDetails_SatB(System.Windows.Visibility.Visible)
             ShowDVBSDetails_SatC(System.Windows.Visibility.Hidden)
             ShowDVBSDetails_SatD(System.Windows.Visibility.Hidden)
         End If
     End Sub
-    Private Sub RadioButtonDisecq10_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        If Me.radioButtonDisecq10.IsChecked Then
+    Private Sub RadioButtonDiseqc10_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        If Me.radioButtonDiseqc10.IsChecked Then
             ShowDVBSDetails_SatA(System.Windows.Visibility.Visible)
             ShowDVBSDetails_SatB(System.Windows.Visibility.Visible)
             ShowDVBSDetails_SatC(System.Windows.Visibility.Visible)
