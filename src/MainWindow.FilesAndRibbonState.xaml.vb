@@ -47,7 +47,7 @@ Partial Public Class MainWindow
                     ' The PDF name is the first free number after the base name: if "_1.pdf" and
                     ' "_2.pdf" exist, the loop stops at "_3.pdf". Dir returns an empty string once
                     ' a name is not found.
-                    Dim strPath As String = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments).ToString
+                    Dim strPath As String = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
                     Dim strBasename As String = "MeldaVik - Beeldcentrale_"
                     Dim strExtension As String = ".pdf"
 
@@ -102,7 +102,7 @@ Partial Public Class MainWindow
 
                 Else
                     ' De afbeelding rechtstreeks afdrukken
-                    dlgPrint.PrintVisual(DirectCast(imgImage, Visual), "MeldaVik Beeldcentrale")
+                    dlgPrint.PrintVisual(imgImage, "MeldaVik Beeldcentrale")
 
                 End If
             End If

@@ -486,8 +486,6 @@ Partial Public Class MainWindow
                             Else
                                 strPatientID = strPatientID.Replace(" ", " Or Patient.Patient_ID = ")
                             End If
-                            If strMyCommand = "" Then
-                            End If
                         End If
                     End If
                 Else
@@ -538,8 +536,6 @@ Partial Public Class MainWindow
 
         ' OverrideCursor applies to the whole application until it is set back to Nothing.
         Mouse.OverrideCursor = Cursors.Arrow
-
-        Trim(My.Application.MijnCommand.ToString())
     End Sub
 
 #End Region

@@ -564,7 +564,7 @@ Partial Public Class MainWindow
 
         ' Only user moves seek the video. Calls from ShowPosition just refresh the text.
         If Not Me.m_bNoRecurrency Then
-            Dim tsNewPosition As TimeSpan = TimeSpan.FromSeconds(Double.Parse(Me.slider_RibbonTab_Start_Position.Value))
+            Dim tsNewPosition As TimeSpan = TimeSpan.FromSeconds(Me.slider_RibbonTab_Start_Position.Value)
 
             Me.VideoMediaElement.Position = tsNewPosition
             Me.m_bMediaElement_IsPlaying = True

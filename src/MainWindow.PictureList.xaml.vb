@@ -582,14 +582,11 @@ Partial Public Class MainWindow
                         Topmost = True
 
                         Dim dragData As DataObject = New DataObject
-                        Dim s() As String = Nothing
 
                         ' Set the drag data to a drag data type
-                        s = New String(0) {}
-                        s(0) = selectedPicture.Source_URL_FullPath
                         ' FileDrop with a one-element array hands drop targets the file itself.
                         ' For a video this is the video file, not its thumbnail.
-                        dragData.SetData(DataFormats.FileDrop, s)
+                        dragData.SetData(DataFormats.FileDrop, New String() {selectedPicture.Source_URL_FullPath})
 
 
                         ' Saved in screen pixels before the drag, so the cursor can be put back
@@ -657,7 +654,6 @@ Partial Public Class MainWindow
                 Dim touchPointPos As TouchPoint = e.GetTouchPoint(Nothing)
 
                 Dim diff As Vector
-                diff = Nothing
                 ' Distance from the touch-down point in window coordinates, using the left and top
                 ' of the contact bounds.
                 diff.X = touchPoint.Bounds.Left - touchPointPos.Bounds.Left
@@ -671,11 +667,8 @@ Partial Public Class MainWindow
                         m_bIsDragging = True
                         Topmost = True
                         Dim dragData As DataObject = New DataObject
-                        Dim s() As String = Nothing
 
-                        s = New String(0) {}
-                        s(0) = selectedPicture.Source_URL_FullPath
-                        dragData.SetData(DataFormats.FileDrop, s)
+                        dragData.SetData(DataFormats.FileDrop, New String() {selectedPicture.Source_URL_FullPath})
 
                         cursorPosition = Me.PointToScreen(touchPoint.Position)
                         DragDrop.DoDragDrop(Me, dragData, DragDropEffects.Copy)

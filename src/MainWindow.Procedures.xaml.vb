@@ -262,7 +262,6 @@ Partial Public Class MainWindow
             Dim pixelHeight As Integer = CInt(videoSize.Height * scale)
             Dim renderTarget As New RenderTargetBitmap(pixelWidth, pixelHeight, dpiX, dpiY, PixelFormats.Pbgra32)
             Dim videoVisual As New DrawingVisual()
-            Dim naturalDuration As Duration
             Dim snapshotFrame As BitmapFrame
             Dim fileName As String
             Dim outputStream As FileStream
@@ -270,10 +269,6 @@ Partial Public Class MainWindow
                 context.DrawVideo(player, New Rect(0, 0, videoSize.Width, videoSize.Height))
             End Using
             renderTarget.Render(videoVisual)
-            naturalDuration = player.NaturalDuration
-            If naturalDuration.HasTimeSpan Then
-                Dim totalSeconds As Integer = CInt(naturalDuration.TimeSpan.TotalSeconds)
-            End If
             snapshotFrame = TryCast(BitmapFrame.Create(renderTarget).GetCurrentValueAsFrozen(), BitmapFrame)
             Dim encoder As New PngBitmapEncoder()
             encoder.Frames.Add(snapshotFrame)
@@ -297,7 +292,7 @@ Partial Public Class MainWindow
     ''' <returns></returns>
     Private Function GetTempPictureName(sFileNameExtension As String) As String
         Try
-            Dim TempPictureURL_FullPath As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData).ToString
+            Dim TempPictureURL_FullPath As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData)
             ' The name combines the ApplicationData folder, a fixed subfolder and a year_month_day
             ' prefix, so numbering starts again each day.
             TempPictureURL_FullPath = TempPictureURL_FullPath & "\MeldaVik\Database Test\TempPictures\MeldaVik_Snapshot_" & Year(Now).ToString & "_" & Format(Month(Now), "00") & "_" & Format(Microsoft.VisualBasic.DateAndTime.Day(Now), "00") & "_"
@@ -461,7 +456,7 @@ Partial Public Class MainWindow
                 ' The image is scaled to the full margin width, keeping its aspect ratio, and
                 ' centred vertically. For example, margins of 650x900 and an image of 1300x1000
                 ' give a ratio of 0.5, a height of 500, and a top of Top + 450 - 250.
-                SizeRatio = CDbl(PrintWidth / Bm.Width)
+                SizeRatio = PrintWidth / Bm.Width
                 PrintHeight = Bm.Height * SizeRatio
                 TopMargin = TopMargin + (e.MarginBounds.Height \ 2) - (PrintHeight \ 2)
                 e.Graphics.DrawImage(Bm, LeftMargin, TopMargin, PrintWidth, PrintHeight)
@@ -490,8 +485,8 @@ Partial Public Class MainWindow
         ' Volgens MS is dit goed, en geeft toch geen args mee => http://msdn.microsoft.com/en-us/library/system.windows.threading.dispatcherobject.dispatcher.aspx
         Try
             Dim frame As New DispatcherFrame()
-            Dispatcher.CurrentDispatcher.BeginInvoke(DispatcherPriority.Background, New System.Windows.Threading.DispatcherOperationCallback(AddressOf ExitFrame), DirectCast(frame, Object))
-            Dispatcher.PushFrame(DirectCast(frame, DispatcherFrame))
+            Dispatcher.CurrentDispatcher.BeginInvoke(DispatcherPriority.Background, New System.Windows.Threading.DispatcherOperationCallback(AddressOf ExitFrame), frame)
+            Dispatcher.PushFrame(frame)
         Catch ex As Exception
         End Try
 
@@ -499,11 +494,9 @@ Partial Public Class MainWindow
 
     ' http://msdn.microsoft.com/en-us/library/system.windows.threading.dispatcherframe.aspx
     Private Function ExitFrame(f As Object) As Object
-        Dim frame As Object
         Try
-            frame = f
             ' Setting Continue to False makes Dispatcher.PushFrame in DoEvents return.
-            DirectCast(frame, DispatcherFrame).[Continue] = False
+            DirectCast(f, DispatcherFrame).[Continue] = False
         Catch ex As Exception
             Return Nothing
         End Try

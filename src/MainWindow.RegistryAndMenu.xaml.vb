@@ -53,8 +53,6 @@ Partial Public Class MainWindow
                             ' and the SSPI string below is used.
                             If strSQLServer_UserID = "" Then
                                 strSQLServer_Password = ""
-                            ElseIf strSQLServer_UserID = "" Then
-                                strSQLServer_Password = ""
                             Else
                                 strSQLServer_Password = ""
                                 ' When a user id is set but no password is stored, a fixed default
@@ -63,7 +61,7 @@ Partial Public Class MainWindow
                                     strSQLServer_Password = My.Computer.Registry.CurrentUser.OpenSubKey(m_strRegistryPath & "Startup").GetValue("SQLServer_Password").ToString
                                 End If
 
-                                If strSQLServer_Password = "" AndAlso strSQLServer_Password = "" Then
+                                If strSQLServer_Password = "" Then
                                     strSQLServer_Password = "<DEFAULT_SQLSERVER_PASSWORD>"
                                 End If
 
@@ -90,13 +88,13 @@ Partial Public Class MainWindow
                 Else
                     ' If there is no stored database, the test database in the user's AppData is
                     ' used. Its path contains "Test", so m_bIsProduction becomes False.
-                    strPathAndDatabaseName = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData).ToString & "\MeldaVik\Database Test\MeldaVik.mdb"
+                    strPathAndDatabaseName = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\MeldaVik\Database Test\MeldaVik.mdb"
                     m_strConnection = "Provider=Microsoft.Jet.OLEDB.4.0;User Id=admin;Password=;Data Source=" & strPathAndDatabaseName
                 End If
             Else
                 Dim strMessage As String = "MeldaVik is op deze computer niet geïnstalleerd." & Environment.NewLine & Environment.NewLine & "Neem contact op met uw systeembeheerder om de installatie te beoordelen."
                 MessageBox.Show(Me, strMessage, Application.Current.Resources("applicationTitle"), MessageBoxButton.OK, MessageBoxImage.Information, MessageBoxResult.OK)
-                strPathAndDatabaseName = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData).ToString & "\MeldaVik\Database Test\MeldaVik.mdb"
+                strPathAndDatabaseName = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\MeldaVik\Database Test\MeldaVik.mdb"
                 m_strConnection = "Provider=Microsoft.Jet.OLEDB.4.0;User Id=admin;Password=;Data Source=" & strPathAndDatabaseName
             End If
 
@@ -130,7 +128,7 @@ Partial Public Class MainWindow
                 Else
                     ' Any other file name returns the AppData test folder, even though the
                     ' connection string still points to the registry path.
-                    strDatabaseDirectory = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData).ToString & "\MeldaVik\Database Test\"
+                    strDatabaseDirectory = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\MeldaVik\Database Test\"
                 End If
 
             Else
@@ -150,7 +148,7 @@ Partial Public Class MainWindow
                     strDatabaseDirectory = Replace(strPathAndDatabaseName, "\MeldaVikSQL.mdf", "\")
 
                 Else
-                    strDatabaseDirectory = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData).ToString & "\MeldaVik\Database Test\"
+                    strDatabaseDirectory = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\MeldaVik\Database Test\"
                 End If
 
             End If
@@ -403,7 +401,7 @@ Partial Public Class MainWindow
 
                         ' Val reads only the leading number, so "1234 abc" gives 1234 and
                         ' non-numeric text gives 0. If several rows come back, the last one wins.
-                        m_lCurrentVersionMeldaVik = CLng(Val(dr.Item(0).ToString).ToString())
+                        m_lCurrentVersionMeldaVik = CLng(Val(dr.Item(0).ToString))
                     End While
 
                     dr.Close()

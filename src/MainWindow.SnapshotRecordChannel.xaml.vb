@@ -38,15 +38,14 @@ Partial Public Class MainWindow
                         ' sizes stay equal.
                         Dim bitmapSource As Windows.Media.Imaging.RenderTargetBitmap = New System.Windows.Media.Imaging.RenderTargetBitmap(bitmapWidth, bitmapHeight, dpiX, dpiY, System.Windows.Media.PixelFormats.Pbgra32)
 
-                        Dim el As UIElement = VideoMediaElement
                         ' RenderTargetBitmap draws the visual at its layout offset, so the element
                         ' is arranged at the origin with its pixel size, rendered, and then put
                         ' back into the bounds saved here.
-                        Dim originalBounds As Rect = Media.VisualTreeHelper.GetDescendantBounds(el)
+                        Dim originalBounds As Rect = Media.VisualTreeHelper.GetDescendantBounds(VideoMediaElement)
                         Dim correctSize As Rect = New Rect(New Size(elementSize.Width, elementSize.Height))
-                        el.Arrange(correctSize)
+                        VideoMediaElement.Arrange(correctSize)
                         bitmapSource.Render(VideoMediaElement)
-                        el.Arrange(originalBounds)
+                        VideoMediaElement.Arrange(originalBounds)
 
                         Dim strPath As String = GetTempPictureName(".bmp")
                         Using fileStream As IO.FileStream = New System.IO.FileStream(strPath, IO.FileMode.Create)
@@ -134,10 +133,8 @@ Partial Public Class MainWindow
                         End If
                         UpdateProgressBar(ProgressBar.Value + 1)
 
-                        ' Comparison binds tighter than Not in Visual Basic, so this reads Not
-                        ' (bSnapShotAdded = False) and the list is only updated when the picture
-                        ' was added.
-                        If Not bSnapShotAdded = False Then
+                        ' The list is only updated when the picture was added.
+                        If bSnapShotAdded Then
                             If currentPictures.Count > 0 Then
                                 With listCurrentPictures
                                     labelSnapshot.Text = "De snapshot wordt gemaakt... opslaan... tonen..."

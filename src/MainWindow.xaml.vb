@@ -133,7 +133,7 @@ Partial Public Class MainWindow
             ' before showing any window.
             If Process.GetProcessesByName(Process.GetCurrentProcess.ProcessName).Length > 1 Then
                 Try
-                    Dim strCommand As String = Trim(My.Application.MijnCommand.ToString)
+                    Dim strCommand As String = Trim(My.Application.MijnCommand)
                     ' An empty command line is not sent; the second copy just exits.
                     If Not (strCommand = String.Empty) Then
                         Dim namedPipe As New NamedPipeManager(m_strNamedPipeName)
@@ -153,7 +153,7 @@ Partial Public Class MainWindow
                 ' The splash and command parsing happen only in the first copy. Commands from
                 ' later copies arrive through the named pipe instead.
                 My.Application.ShowSplash()
-                Dim sMijnCommand As String = Trim(My.Application.MijnCommand.ToString)
+                Dim sMijnCommand As String = Trim(My.Application.MijnCommand)
                 ParseMijnCommand(sMijnCommand, False)
             End If
         Catch ex As Exception

@@ -247,7 +247,6 @@ Partial Public Class windowSettings
                         comboBoxSatNamesB.Items.Clear()
                         comboBoxSatNamesC.Items.Clear()
                         comboBoxSatNamesD.Items.Clear()
-                        Dim aantal As Integer = satelliteNames.Count
                         For i = 0 To satelliteNames.Count - 1
                             comboBoxSatNamesA.Items.Add(satelliteNames.Item(i))
                             comboBoxSatNamesB.Items.Add(satelliteNames.Item(i))
