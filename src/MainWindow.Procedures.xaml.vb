@@ -12,7 +12,7 @@ Imports QuadaLor.Request
 Partial Public Class MainWindow
     Inherits Window
 
-#Region "Algemene procedures => gereed 26 juni"
+#Region "Algemene procedures"
     Private Sub ChannelChanged()
         Try
             ' Selection changes made while the form is loading must not start the tuner.
@@ -314,7 +314,7 @@ Partial Public Class MainWindow
 
 #End Region
 
-#Region "Timer => Gereed 26 juni 2024"
+#Region "Timer"
     ' An event handler
     Public Sub DispatcherTimer_Tick(ByVal sender As Object, ByVal e As System.EventArgs)
 
@@ -411,7 +411,7 @@ Partial Public Class MainWindow
 
 #End Region
 
-#Region "Printing Procedures => gereed 27 juni 2024"
+#Region "Printing Procedures"
 
     ''' <summary>
     ''' This requires a selected CurrentPicture. The print buttons are enabled only while
@@ -473,7 +473,7 @@ Partial Public Class MainWindow
 
 #End Region
 
-#Region "Service Opvragen met formeel - technische Name gereed 27 juni 2024"
+#Region "DoEvents"
     ''' <summary>
     ''' This pushes a nested dispatcher frame that ends when ExitFrame runs at Background priority,
     ''' so pending render and input work runs first. Other event handlers of this window can run
@@ -505,7 +505,7 @@ Partial Public Class MainWindow
 
 #End Region
 
-#Region "Mediahandeling Windows => gereed 27 juni 2024"
+#Region "Mediahandeling Windows"
 
     ''' <summary>
     ''' Dispatcher.Invoke runs the request on the UI thread and blocks the caller until it finishes.
@@ -532,7 +532,7 @@ Partial Public Class MainWindow
 
 #End Region
 
-#Region "Openen ruimere procedures => gereed 27 juni 2024"
+#Region "Openen ruimere procedures"
 
     Private Sub OpenFormSettings()
         Try

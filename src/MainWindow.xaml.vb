@@ -28,13 +28,13 @@ Imports System.Windows.Media.Animation
 Partial Public Class MainWindow
     Inherits Window
 
-    Private Const NonBreakingSpace As String = ChrW(160)   'Karakter 160 = Character.toString((char)160);
+    Private Const NonBreakingSpace As String = ChrW(160)
     ''' <summary>
     ''' Character 160 is a non-breaking space, which keeps these words on one line. This text ends
     ''' with a non-breaking space, while the saved text ends with an ordinary space.
     ''' </summary>
-    Private Const SaveResult_NotSaved As String = ChrW(160) & "Resultaat" & ChrW(160) & "bevraging" & ChrW(160)   ' 160 = NonBreakSpace
-    Private Const SaveResult_Saved As String = ChrW(160) & "Resultaat" & ChrW(160) & "bevraging opgeslagen "   ' 160 = NonBreakSpace
+    Private Const SaveResult_NotSaved As String = NonBreakingSpace & "Resultaat" & NonBreakingSpace & "bevraging" & NonBreakingSpace
+    Private Const SaveResult_Saved As String = NonBreakingSpace & "Resultaat" & NonBreakingSpace & "bevraging opgeslagen "
     Private ReadOnly m_strAppTitle As String = "MeldaVik Beeldcentrale"
 
     Private serviceFactory As WinTVPublic.ServiceFactory
