@@ -174,7 +174,7 @@ Partial Public Class MainWindow
                     .ScrollIntoView(.SelectedItem)
 
                     ' Tab 0 holds imgImage; tab 1 holds the video and the live feed.
-                    If TabSource.SelectedIndex <> 0 Then TabSource.SelectedIndex = 0
+                    If TabSource.SelectedIndex <> TabNames.TabName_Photo Then TabSource.SelectedIndex = TabNames.TabName_Photo
 
                     Dim selectedPicture = CType(.SelectedItem, CurrentPicture)
                     If selectedPicture IsNot Nothing Then
@@ -182,7 +182,7 @@ Partial Public Class MainWindow
                         imgImage.Source = New BitmapImage(New Uri(selectedPicture.ListBoxPicture_URL_FullPath))
 
                         ' Tabblad openen
-                        If TabSource.SelectedIndex <> 0 Then TabSource.SelectedIndex = 0
+                        If TabSource.SelectedIndex <> TabNames.TabName_Photo Then TabSource.SelectedIndex = TabNames.TabName_Photo
 
                     Else
                         imgImage.Visibility = Windows.Visibility.Hidden
@@ -271,7 +271,7 @@ Partial Public Class MainWindow
                         VideoMediaElement.Volume = CInt(slider_RibbonTab_Start_Audio.Value) / 100
                         Tab_TV.Visibility = Visibility.Visible
                         ' Tabblad openen
-                        If TabSource.SelectedIndex <> 1 Then TabSource.SelectedIndex = 1
+                        If TabSource.SelectedIndex <> TabNames.TabName_TV Then TabSource.SelectedIndex = TabNames.TabName_TV
 
                         ' These flags are set before SetSlider_RibbonTab_Start_Position, because
                         ' that method calls SetEnabled, which reads them.
@@ -339,7 +339,7 @@ Partial Public Class MainWindow
         Try
             ' And and Or here are not short-circuit: every operand is evaluated, which is harmless
             ' because they are all plain Boolean values.
-            If TabSource.SelectedIndex = 1 And (m_bMediaElement_IsVisible Or m_bHauppauge_IsVisible) Then
+            If TabSource.SelectedIndex = TabNames.TabName_TV And (m_bMediaElement_IsVisible Or m_bHauppauge_IsVisible) Then
 
                 ' While muted the volume slider stays disabled, so the volume cannot be changed
                 ' while muted.

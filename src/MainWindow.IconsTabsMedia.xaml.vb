@@ -155,7 +155,7 @@ Partial Public Class MainWindow
             ' Every tab change resets the status bar to the ready text.
             lblStatusbar_CurrentStatus.Content = "Gereed"
             Select Case TabSource.SelectedIndex
-                Case 0
+                Case TabNames.TabName_Photo
                     ' Image
                     imgPause.Visibility = Visibility.Hidden
 
@@ -190,7 +190,7 @@ Partial Public Class MainWindow
 
                 ' All video surfaces are hidden first, so at most one source or the pause image
                 ' becomes visible below.
-                Case 1
+                Case TabNames.TabName_TV
                     ' TV
 
                     imgImage.Visibility = Visibility.Hidden

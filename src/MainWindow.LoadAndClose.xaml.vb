@@ -175,7 +175,7 @@ Partial Public Class MainWindow
                 If m_strLastTab = "1" AndAlso m_strLastChannel <> "" AndAlso
                    m_iLastIndexVideo > -1 Then    'start scherm is TV camera
 
-                    TabSource.SelectedIndex = 1
+                    TabSource.SelectedIndex = TabNames.TabName_TV
                     RibbonTab_Start_SnapShot.Visibility = Visibility.Visible
                     RibbonTab_Start_Record.Visibility = Visibility.Visible
                     RibbonTab_Start_VideoSource.Visibility = Visibility.Visible
@@ -295,9 +295,9 @@ Partial Public Class MainWindow
             ' The WinTV picture is told to fit the new host size after the host is made visible,
             ' except while paused, when the pause image is shown instead.
             Select Case TabSource.SelectedIndex
-                Case 0
+                Case TabNames.TabName_Photo
 
-                Case 1
+                Case TabNames.TabName_TV
                     If liveTVServices_TV IsNot Nothing And m_bHauppauge_IsVisible Then
                         If m_bHauppauge_IsPaused = True Then
                             imgPause.Visibility = Visibility.Hidden

@@ -266,8 +266,8 @@ Partial Public Class MainWindow
                             .UpdateLayout()
                             .ScrollIntoView(.SelectedItem)
 
-                            If Me.TabSource.SelectedIndex <> 0 Then
-                                Me.TabSource.SelectedIndex = 0
+                            If Me.TabSource.SelectedIndex <> TabNames.TabName_Photo Then
+                                Me.TabSource.SelectedIndex = TabNames.TabName_Photo
                             End If
 
                             ' *** Get picture ***
@@ -277,8 +277,8 @@ Partial Public Class MainWindow
                                 Me.imgImage.Visibility = Visibility.Visible
                                 Me.imgImage.Source = New BitmapImage(New Uri(pictureSelectedItem.ListBoxPicture_URL_FullPath))
                                 ' Activate tab "Start"
-                                If Me.TabSource.SelectedIndex <> 0 Then
-                                    Me.TabSource.SelectedIndex = 0
+                                If Me.TabSource.SelectedIndex <> TabNames.TabName_Photo Then
+                                    Me.TabSource.SelectedIndex = TabNames.TabName_Photo
                                 End If
                             Else
                                 Me.imgImage.Visibility = Visibility.Hidden
@@ -329,8 +329,8 @@ Partial Public Class MainWindow
                         .UpdateLayout()
                         .ScrollIntoView(.SelectedItem)
 
-                        If Me.TabSource.SelectedIndex <> 0 Then
-                            Me.TabSource.SelectedIndex = 0
+                        If Me.TabSource.SelectedIndex <> TabNames.TabName_Photo Then
+                            Me.TabSource.SelectedIndex = TabNames.TabName_Photo
                         End If
 
                         ' *** Get picture ***
@@ -340,8 +340,8 @@ Partial Public Class MainWindow
                             Me.imgImage.Visibility = Visibility.Visible
                             Me.imgImage.Source = New BitmapImage(New Uri(pictureSelectedItem.ListBoxPicture_URL_FullPath))
                             ' Activate tab "Start"
-                            If Me.TabSource.SelectedIndex <> 0 Then
-                                Me.TabSource.SelectedIndex = 0
+                            If Me.TabSource.SelectedIndex <> TabNames.TabName_Photo Then
+                                Me.TabSource.SelectedIndex = TabNames.TabName_Photo
                             End If
                         Else
                             Me.imgImage.Visibility = Visibility.Hidden

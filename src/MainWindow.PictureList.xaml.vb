@@ -155,8 +155,8 @@ Partial Public Class MainWindow
                     .UpdateLayout()
                     .ScrollIntoView(.SelectedItem)
 
-                    If (TabSource.SelectedIndex <> 0) Then
-                        TabSource.SelectedIndex = 0
+                    If (TabSource.SelectedIndex <> TabNames.TabName_Photo) Then
+                        TabSource.SelectedIndex = TabNames.TabName_Photo
                     End If
 
                     Dim selectedPicture As CurrentPicture = CType(.SelectedItem, CurrentPicture)
@@ -173,8 +173,8 @@ Partial Public Class MainWindow
 
                             imgImage.Source = New BitmapImage(New Uri(selectedPicture.ListBoxPicture_URL_FullPath))
 
-                            If (TabSource.SelectedIndex <> 0) Then
-                                TabSource.SelectedIndex = 0
+                            If (TabSource.SelectedIndex <> TabNames.TabName_Photo) Then
+                                TabSource.SelectedIndex = TabNames.TabName_Photo
                             End If
                         Else
                             m_bMediaElement_IsPlaying = True
@@ -204,8 +204,8 @@ Partial Public Class MainWindow
                             VideoMediaElement.Visibility = Windows.Visibility.Visible
                             Tab_TV.Visibility = Windows.Visibility.Visible
 
-                            If (TabSource.SelectedIndex <> 1) Then
-                                TabSource.SelectedIndex = 1
+                            If (TabSource.SelectedIndex <> TabNames.TabName_TV) Then
+                                TabSource.SelectedIndex = TabNames.TabName_TV
                             Else
                                 ' Setting SelectedIndex to the value it already has raises no
                                 ' SelectionChanged, so the handler's work is called directly.
@@ -291,8 +291,8 @@ Partial Public Class MainWindow
                         ' Left unhandled so the button itself still receives the press.
                         e.Handled = False
 
-                        If (TabSource.SelectedIndex <> 0) Then
-                            TabSource.SelectedIndex = 0
+                        If (TabSource.SelectedIndex <> TabNames.TabName_Photo) Then
+                            TabSource.SelectedIndex = TabNames.TabName_Photo
                         End If
 
                         Exit While
@@ -351,8 +351,8 @@ Partial Public Class MainWindow
                         bFound = True
                         e.Handled = False
 
-                        If (TabSource.SelectedIndex <> 0) Then
-                            TabSource.SelectedIndex = 0
+                        If (TabSource.SelectedIndex <> TabNames.TabName_Photo) Then
+                            TabSource.SelectedIndex = TabNames.TabName_Photo
                         End If
 
                         Exit While
@@ -386,8 +386,8 @@ Partial Public Class MainWindow
                             VideoMediaElement.IsMuted = True
                         End If
 
-                        If (TabSource.SelectedIndex <> 0) Then
-                            TabSource.SelectedIndex = 0
+                        If (TabSource.SelectedIndex <> TabNames.TabName_Photo) Then
+                            TabSource.SelectedIndex = TabNames.TabName_Photo
                         End If
                     Else
                         m_bMediaElement_IsPlaying = True
@@ -427,8 +427,8 @@ Partial Public Class MainWindow
                         VideoMediaElement.Visibility = Windows.Visibility.Visible
                         Tab_TV.Visibility = Windows.Visibility.Visible
 
-                        If (TabSource.SelectedIndex <> 1) Then
-                            TabSource.SelectedIndex = 1
+                        If (TabSource.SelectedIndex <> TabNames.TabName_TV) Then
+                            TabSource.SelectedIndex = TabNames.TabName_TV
                         Else
                             TabSelectionChanged()
                         End If
@@ -476,8 +476,8 @@ Partial Public Class MainWindow
                                 VideoMediaElement.IsMuted = True
                             End If
 
-                            If (TabSource.SelectedIndex <> 0) Then
-                                TabSource.SelectedIndex = 0
+                            If (TabSource.SelectedIndex <> TabNames.TabName_Photo) Then
+                                TabSource.SelectedIndex = TabNames.TabName_Photo
                             End If
                         Else
                             m_bMediaElement_IsPlaying = True
@@ -514,8 +514,8 @@ Partial Public Class MainWindow
                             VideoMediaElement.Visibility = Windows.Visibility.Visible
                             Tab_TV.Visibility = Windows.Visibility.Visible
 
-                            If (TabSource.SelectedIndex <> 1) Then
-                                TabSource.SelectedIndex = 1
+                            If (TabSource.SelectedIndex <> TabNames.TabName_TV) Then
+                                TabSource.SelectedIndex = TabNames.TabName_TV
                             Else
                                 TabSelectionChanged()
                             End If

@@ -358,7 +358,7 @@ Partial Public Class MainWindow
                     pictureBox_TV.Visible = True
                     imgPause.Visibility = Visibility.Hidden
                 End If
-            ElseIf TabSource.SelectedIndex = 1 Then
+            ElseIf TabSource.SelectedIndex = TabNames.TabName_TV Then
                 ' Alleen uitvoeren als er geen foto wordt getoond en er geen mediaelement actief is
                 txt_RibbonTab_Start_SnapShot_Duration.Text = String.Empty
                 labelSnapshot.Text = "Geen kanaal actief: klik op 'Videobron' om te herstarten"
@@ -604,15 +604,15 @@ Partial Public Class MainWindow
                         .BringIntoView()
                         .UpdateLayout()
                         .ScrollIntoView(.SelectedItem)
-                        If TabSource.SelectedIndex <> 0 Then
-                            TabSource.SelectedIndex = 0   ' 0 is de reguliere lijst van files en pictures
+                        If TabSource.SelectedIndex <> TabNames.TabName_Photo Then
+                            TabSource.SelectedIndex = TabNames.TabName_Photo   ' 0 is de reguliere lijst van files en pictures
                         End If
                         Dim current As CurrentPicture = DirectCast(.SelectedItem, CurrentPicture)
                         If current IsNot Nothing Then
                             imgImage.Visibility = Visibility.Visible
                             imgImage.Source = New BitmapImage(New Uri(current.ListBoxPicture_URL_FullPath))
-                            If TabSource.SelectedIndex <> 0 Then
-                                TabSource.SelectedIndex = 0   ' 0 is de reguliere lijst van files en pictures
+                            If TabSource.SelectedIndex <> TabNames.TabName_Photo Then
+                                TabSource.SelectedIndex = TabNames.TabName_Photo   ' 0 is de reguliere lijst van files en pictures
                             End If
                         Else : imgImage.Visibility = Visibility.Hidden
                         End If

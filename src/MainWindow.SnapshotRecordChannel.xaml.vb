@@ -159,7 +159,7 @@ Partial Public Class MainWindow
                                     .ScrollIntoView(.SelectedItem)
 
                                     ' Tab 0 is switched to so the new picture is in view.
-                                    If TabSource.SelectedIndex <> 0 Then TabSource.SelectedIndex = 0
+                                    If TabSource.SelectedIndex <> TabNames.TabName_Photo Then TabSource.SelectedIndex = TabNames.TabName_Photo
 
                                     Dim objSelectedItem As Request.CurrentPicture = .SelectedItem
                                     UpdateProgressBar(ProgressBar.Value + 1)
@@ -167,7 +167,7 @@ Partial Public Class MainWindow
                                     If objSelectedItem IsNot Nothing Then
                                         imgImage.Visibility = Visibility.Visible
                                         imgImage.Source = New System.Windows.Media.Imaging.BitmapImage(New Uri(objSelectedItem.ListBoxPicture_URL_FullPath))
-                                        If TabSource.SelectedIndex <> 0 Then TabSource.SelectedIndex = 0
+                                        If TabSource.SelectedIndex <> TabNames.TabName_Photo Then TabSource.SelectedIndex = TabNames.TabName_Photo
                                     Else
                                         imgImage.Visibility = Visibility.Hidden
                                         labelSnapshot.Text = "De snapshot wordt gemaakt... opslaan... tonen niet gelukt"
