@@ -71,7 +71,7 @@ Partial Public Class MainWindow
                             ' These handlers do the page drawing; the PrintDialog settings are not
                             ' passed on to this PrintDocument.
                             AddHandler pd.PrintPage, AddressOf DocPrintPage
-                            AddHandler pd.BeginPrint, AddressOf DocBeginprint
+                            AddHandler pd.BeginPrint, AddressOf DocBeginPrint
                             pd.PrinterSettings.PrinterName = "Microsoft Print to PDF"
                             ' PrintToFile with PrintFileName sends the driver's output to the
                             ' numbered name chosen above.

@@ -49,7 +49,7 @@ Partial Public Class MainWindow
             pictureBox_TV.Visible = False
             DoEvents()
 
-            If liveTvServices_TV Is Nothing Then
+            If liveTVServices_TV Is Nothing Then
                 liveTVServices_TV = serviceFactory.StartLiveTV(pictureBox_TV.Handle, channel)
             Else
                 liveTVServices_TV.SetMute(True)
@@ -73,7 +73,7 @@ Partial Public Class MainWindow
                 ' The first retry comes after a one-second pause. If that fails, this loop makes
                 ' up to 30 more attempts with one second of sleep each, so giving up takes about
                 ' 31 seconds. The UI thread is blocked apart from the DoEvents calls.
-                Do Until ((liveTvServices_TV IsNot Nothing) Or Teller < 1)
+                Do Until ((liveTVServices_TV IsNot Nothing) Or Teller < 1)
                     liveTVServices_TV = serviceFactory.StartLiveTV(pictureBox_TV.Handle, channel)
                     System.Threading.Thread.Sleep(1000)
                     If channel IsNot Nothing Then
@@ -417,7 +417,7 @@ Partial Public Class MainWindow
     ''' This requires a selected CurrentPicture. The print buttons are enabled only while
     ''' listCurrentPictures has a selection.
     ''' </summary>
-    Private Sub DocBeginprint(sender As Object, e As PrintEventArgs)
+    Private Sub DocBeginPrint(sender As Object, e As PrintEventArgs)
 
         ' Initialiseer actueel paginanr in de printbuffer:
         m_iCurrentPage = 0
